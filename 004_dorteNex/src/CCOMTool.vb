@@ -1,0 +1,123 @@
+Imports gardeTix
+Imports albeVex
+Imports System.Runtime.InteropServices
+
+
+''' <summary>
+''' Create a windows application.
+''' </summary>
+<ComVisible(False)> _
+Friend NotInheritable Class CCOMTool
+    Implements IPlugin
+
+
+#Region "Constructor"
+    ''' <summary>
+    ''' Constructor
+    ''' </summary>
+    Public Sub New()
+
+    End Sub
+    ''' <summary>
+    ''' Constructor
+    ''' </summary>
+    Public Sub New(ByVal szProgID As String)
+    End Sub
+
+    ''' <summary>
+    ''' Takes the context ByRef, as the IPlugin overloads do. This constructor neither reads nor
+    ''' replaces it.
+    ''' </summary>
+    Public Sub New(ByRef Value As gardeTix.IPluginContext)
+    End Sub
+
+    ''' <summary>
+    ''' Always reports True without doing any work.
+    ''' </summary>
+    Private Function InitObject() As Boolean
+		Return True
+    End Function
+#End Region
+
+	Private _COMProgID As String
+	Private _COMType As System.Type
+	Private _COMObject As Object
+	Private _COMMethodParms() As Object
+	Private _eLog As cLog
+
+
+	''' <summary>
+	''' Hands out the held object reference itself, not a copy. Callers share its state with this
+	''' wrapper.
+	''' </summary>
+	Public ReadOnly Property RawTool() As Object
+		Get
+			Return _COMObject
+		End Get
+	End Property
+
+    ''' <summary>
+    ''' The setter discards its value. The getter only returns _COMProgID, which nothing in this
+    ''' class assigns.
+    ''' </summary>
+    Property ProgId() As String Implements IPlugin.ProgId
+        Get
+			Return _COMProgID
+        End Get
+        Set(ByVal Value As String)
+
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' No result is assigned, so both GetMessage overloads return Nothing.
+    ''' </summary>
+    Public Function GetMessage() As String Implements IPlugin.GetMessage
+
+    End Function
+
+    Public Function GetMessage(ByRef Value As IPluginContext) As String Implements IPlugin.GetMessage
+
+    End Function
+
+    Public Sub PluginStart() Implements IPlugin.PluginStart
+
+    End Sub
+
+    Public Sub PluginStart(ByRef Value As IPluginContext) Implements IPlugin.PluginStart
+
+    End Sub
+
+    Public Sub PluginStop() Implements IPlugin.PluginStop
+
+    End Sub
+
+    Public Sub PluginStop(ByRef Value As IPluginContext) Implements IPlugin.PluginStop
+
+    End Sub
+
+    Public Sub PluginRun() Implements IPlugin.PluginRun
+
+    End Sub
+
+    Public Sub PluginRun(ByRef Value As IPluginContext) Implements IPlugin.PluginRun
+
+    End Sub
+
+    Public Sub PluginConfigure() Implements IPlugin.PluginConfigure
+
+    End Sub
+
+    Public Sub PluginConfigure(ByRef Value As IPluginContext) Implements IPlugin.PluginConfigure
+
+    End Sub
+
+    Public Sub PluginStopProcess() Implements IPlugin.PluginStopProcess
+
+    End Sub
+
+    Public Sub PluginStopProcess(ByRef Value As IPluginContext) Implements IPlugin.PluginStopProcess
+
+    End Sub
+
+End Class
