@@ -116,7 +116,7 @@ Public Class cMsgBox
 
         'Display line by line.
 NextLine:
-        i = InStr(1, Prompt, Chr$(13))
+        i = InStr(1, Prompt, Chr(13))
 
         If i = 0 Then
             'Single line,
@@ -130,7 +130,7 @@ NextLine:
                 Prompt = Right$(Prompt, Len(Prompt) - i - 1)
 
                 'Check if there is another line
-                i = InStr(1, Prompt, Chr$(13))
+                i = InStr(1, Prompt, Chr(13))
 
                 If i = 0 Then
                     'Last line.

@@ -60,9 +60,8 @@
         Me.cmd0.TabStop = True
         Me.cmd0.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
         Me.cmd0.Enabled = True
-        Me.cmd0.ButtonShape = ColorButton.ColorButton.EnButtonShape.Style_Round
-        Me.cmd0.BUttonStyle = ColorButton.ColorButton.EnButtonStyle.Style_Pen
-        Me.cmd0.ButtonPenWidth = 10
+        Me.cmd0.ButtonStyle = ColorButton.ColorButton.ButtonStyles.RoundedCorners
+        Me.cmd0.BorderWidth = 10
         Me.cmd0.Visible = True
         Me.cmd0.Font = New System.Drawing.Font("Arial", 11.5!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.cmd0.Name = "cmd0"
@@ -78,9 +77,8 @@
         Me.cmd1.TabStop = True
         Me.cmd1.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
         Me.cmd1.Enabled = True
-        Me.cmd1.ButtonShape = ColorButton.ColorButton.EnButtonShape.Style_Round
-        Me.cmd1.BUttonStyle = ColorButton.ColorButton.EnButtonStyle.Style_Pen
-        Me.cmd1.ButtonPenWidth = 10
+        Me.cmd1.ButtonStyle = ColorButton.ColorButton.ButtonStyles.RoundedCorners
+        Me.cmd1.BorderWidth = 10
         Me.cmd1.Visible = True
         Me.cmd1.Font = New System.Drawing.Font("Arial", 11.5!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.cmd1.Name = "cmd1"
@@ -96,9 +94,8 @@
         Me.cmd2.TabStop = True
         Me.cmd2.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
         Me.cmd2.Enabled = True
-        Me.cmd2.ButtonShape = ColorButton.ColorButton.EnButtonShape.Style_Round
-        Me.cmd2.BUttonStyle = ColorButton.ColorButton.EnButtonStyle.Style_Pen
-        Me.cmd2.ButtonPenWidth = 10
+        Me.cmd2.ButtonStyle = ColorButton.ColorButton.ButtonStyles.RoundedCorners
+        Me.cmd2.BorderWidth = 10
         Me.cmd2.Visible = True
         Me.cmd2.Font = New System.Drawing.Font("Arial", 11.5!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.cmd2.Name = "cmd2"
@@ -114,9 +111,8 @@
         Me.cmd3.TabStop = True
         Me.cmd3.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
         Me.cmd3.Enabled = True
-        Me.cmd3.ButtonShape = ColorButton.ColorButton.EnButtonShape.Style_Round
-        Me.cmd3.BUttonStyle = ColorButton.ColorButton.EnButtonStyle.Style_Pen
-        Me.cmd3.ButtonPenWidth = 10
+        Me.cmd3.ButtonStyle = ColorButton.ColorButton.ButtonStyles.RoundedCorners
+        Me.cmd3.BorderWidth = 10
         Me.cmd3.Visible = True
         Me.cmd3.Font = New System.Drawing.Font("Arial", 11.5!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.cmd3.Name = "cmd3"

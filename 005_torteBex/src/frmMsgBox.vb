@@ -133,10 +133,11 @@ Friend Class frmMsgBox
 
             Dim lIndex As Integer
 
+            Me.AcceptButton = Nothing
             For lIndex = 0 To Me.cmdButton.Count - 1
                 ' Only the button whose index equals lData is flagged. A value outside 0 to 3
                 ' flags none.
-                CType(Me.cmdButton(lIndex), ColorButton.ColorButton).AcceptButton = (lIndex = lData)
+                If lIndex = lData Then Me.AcceptButton = CType(Me.cmdButton(lIndex), ColorButton.ColorButton)
             Next
 
         End Set
@@ -275,7 +276,7 @@ Friend Class frmMsgBox
 
         For Each oButton As ColorButton.ColorButton In cmdButton
 
-            oButton.ButtonPenWidth = 2
+            oButton.BorderWidth = 2
             oButton.Visible = True
             oButton.Left = lIndex
             oButton.Top = IIf(lTop < 0, 20, lTop)

@@ -1,0 +1,19 @@
+''' <summary>
+''' Runs the example named by the first argument: colorbutton, valbevo.
+''' </summary>
+Module Program
+
+    <STAThread()> _
+    Sub Main(ByVal args() As String)
+        Application.EnableVisualStyles()
+        Select Case If(args.Length > 0, args(0).ToLower, "")
+            Case "colorbutton"
+                ColorButtonExample.Run()
+            Case "valbevo"
+                ValbeVoExample.Run(args.Skip(1).ToArray)
+            Case Else
+                Console.WriteLine("usage: examples.exe colorbutton | valbevo COMMAND")
+        End Select
+    End Sub
+
+End Module
