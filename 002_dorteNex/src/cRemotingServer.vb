@@ -21,13 +21,44 @@ Public Class cRemotingServer
         ChannelServices.RegisterChannel(chan, False)
 
         ' register the proxy types with specific URIs
-        With RemotingConfiguration
-            .RegisterWellKnownServiceType(GetType(subSchedulerProxy), _
-                    "SubScheduler", WellKnownObjectMode.SingleCall)
-            .RegisterWellKnownServiceType(GetType(JobStatusProxy), _
-                    "JobStatus", WellKnownObjectMode.SingleCall)
-        End With
+        RemotingConfiguration.RegisterWellKnownServiceType(GetType(subSchedulerProxy), _
+                "SubScheduler", WellKnownObjectMode.SingleCall)
+        RemotingConfiguration.RegisterWellKnownServiceType(GetType(JobStatusProxy), _
+                "JobStatus", WellKnownObjectMode.SingleCall)
 
     End Sub
 
+End Class
+
+''' <summary>
+''' The scheduler as other processes reach it over remoting: each call goes to the shared
+''' cScheduling instance, as clsScheduler's do.
+''' </summary>
+Public Class subSchedulerProxy
+    Inherits MarshalByRefObject
+    Implements valbeVo.IRemoteScheduler
+
+    Public Sub Refresh() Implements valbeVo.IRemoteScheduler.Refresh
+        cScheduling.GetInstance.RefreshTools()
+    End Sub
+
+    Public Sub ShowTools() Implements valbeVo.IRemoteScheduler.ShowTools
+        cScheduling.GetInstance.RunSchedule()
+    End Sub
+
+    Public Sub Shutdown() Implements valbeVo.IRemoteScheduler.Shutdown
+        cScheduling.GetInstance.UnloadTools()
+    End Sub
+
+    Public Sub Start() Implements valbeVo.IRemoteScheduler.Start
+        cScheduling.GetInstance.LoadTools()
+    End Sub
+
+End Class
+
+''' <summary>
+''' The JobStatus service; nothing calls a member of it yet.
+''' </summary>
+Public Class JobStatusProxy
+    Inherits MarshalByRefObject
 End Class

@@ -4,6 +4,7 @@ Module modMain
     Public Const TOKEN_LOW As Integer = 1
     Public Const TOKEN_MEDIUM As Integer = 2
     Public Const TOKEN_HIGH As Integer = 3
+    Private Const S_OPTIONS As String = "Options"
 
     Public Declare Ansi Function GetProcessIntegrityLevel Lib "ala32.dll" () As Integer
     Public Declare Ansi Function IsVista Lib "ala32.dll" () As Integer
@@ -140,7 +141,7 @@ Module modMain
                 i += 1
                 If param = "-taskfile" Then
                     'g_TaskFileGUID set in clientfunctions if not defined already
-                    g_ScheduleJobFileName = Command().Substring(Command().IndexOf("-taskfile") + 10, Command().Length - 10 - (Command().IndexOf("-taskfile") + 10))
+                    g_ScheduleJobFileName = Command().Substring(Command().IndexOf("-taskfile") + 10, Command().Length - (Command().IndexOf("-taskfile") + 10))
                 End If
             Next
 
@@ -200,6 +201,36 @@ Module modMain
     Public Function App_Path() As String
         Return Application.StartupPath
     End Function
+
+    ''' <summary>
+    ''' Opens the program's help at the topic given.
+    ''' </summary>
+    Public Sub OpenHelpFile(ByVal iTopic As Integer)
+        Process.Start(IO.Path.Combine(App_Path(), "help", iTopic & ".htm"))
+    End Sub
+
+    ''' <summary>
+    ''' Loads the options kept in the -taskfile file; the command line's give the defaults.
+    ''' </summary>
+    Public Sub LoadFileAcls()
+        Dim iniTask As New albeVex.ini4(g_ScheduleJobFileName)
+        g_bMinMode = CBool(iniTask.GetString(S_OPTIONS, "MinMode", CStr(g_bCmdMinMode)))
+        g_bLoggingEnable = CBool(iniTask.GetString(S_OPTIONS, "Logging", CStr(g_bCmdLogging)))
+        g_bNotifyEnable = CBool(iniTask.GetString(S_OPTIONS, "Notify", CStr(g_bCmdNotify)))
+        g_iTrayOptionsIndex = CInt(iniTask.GetString(S_OPTIONS, "Tray", CStr(g_iTrayOptionsIndex)))
+    End Sub
+
+    ''' <summary>
+    ''' Writes the options to the -taskfile file.
+    ''' </summary>
+    Public Sub SaveFileAcls()
+        Dim iniTask As New albeVex.ini4(g_ScheduleJobFileName)
+        iniTask.SetString(S_OPTIONS, "MinMode", CStr(g_bMinMode))
+        iniTask.SetString(S_OPTIONS, "Logging", CStr(g_bLoggingEnable))
+        iniTask.SetString(S_OPTIONS, "Notify", CStr(g_bNotifyEnable))
+        iniTask.SetString(S_OPTIONS, "Tray", CStr(g_iTrayOptionsIndex))
+        iniTask.Flush()
+    End Sub
 
     Public Function TaskExists() As Boolean
         Return g_bTaskExists

@@ -39,7 +39,24 @@ Public Interface ITool
     Function GetNextScheduled() As Date
     Function Run(ByVal bScheduleRun As Boolean) As Boolean
     Function Run() As Boolean
-    Function Config(ByVal lHandle As System.IntPtr) As Boolean
+    Function ShowView(ByVal lHandle As System.IntPtr) As Boolean
+    Property ToolFile() As String
+    Function LoadTool(ByVal szFile As String) As Boolean
+    Function RunApplication() As Boolean
+    Function RunApplication(ByVal bScheduleRun As Boolean) As Boolean
+    Function ConfigApplication() As Boolean
+    Function RunActiveX() As Boolean
+    Function RunActiveX(ByVal bScheduleRun As Boolean) As Boolean
+    Function RunPlugin() As Boolean
+    Function RunPlugin(ByVal bScheduleRun As Boolean) As Boolean
+    Function ConfigActiveX() As Boolean
+    Function ConfigPlugin() As Boolean
+    Sub FreeTool()
+    Sub FreeActiveX()
+    Sub FreePlugin()
+    Sub ShowConfigView(ByVal lHandle As System.IntPtr)
+    Sub RegisterFile()
+    Function ExpandPath() As String
 
 #End Region
 

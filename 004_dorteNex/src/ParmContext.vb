@@ -1,4 +1,4 @@
-Imports gardeTix.IPluginContext
+Imports gardeTix
 
 ''' <summary>
 ''' A class with no access modifier is Friend, so it is visible only inside this assembly.

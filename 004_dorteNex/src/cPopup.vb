@@ -12,7 +12,7 @@ Imports System.Threading
     ComVisible(True)> _
 Public Class clsPopup
 
-    Private m_popup As cPopup
+    Private m_popup As New cPopup
 
     ''' <summary>
     ''' Does the form exists?
@@ -48,6 +48,108 @@ Public Class clsPopup
         m_popup.ShowContract(lContract, szContractType, dExpiration, szCustNo, szRedundancyFilePath)
     End Sub
 End Class
+
+#Region "cPopup"
+
+''' <summary>
+''' Shows the popups, the alert and the contract on the popup UI thread, a thread of its own with a
+''' message loop, so that a request from any thread shows its window and answers clicks.
+''' </summary>
+<ComVisible(False)> _
+Friend NotInheritable Class cPopup
+    Implements IRemotePopup
+
+    Private Const WAIT_MS As Integer = 10000
+    Private Shared m_UI As Control
+    Private Shared m_frmAlert As Form
+
+    Public Sub New()
+        SyncLock GetType(cPopup)
+            If m_UI Is Nothing Then
+                Dim evtReady As New ManualResetEvent(False)
+                Dim t As New Thread(Sub()
+                                        m_UI = New Control
+                                        m_UI.CreateControl()
+                                        Dim h As IntPtr = m_UI.Handle
+                                        evtReady.Set()
+                                        Application.Run()
+                                    End Sub)
+                t.SetApartmentState(ApartmentState.STA)
+                t.IsBackground = True
+                t.Start()
+                evtReady.WaitOne()
+            End If
+        End SyncLock
+    End Sub
+
+    ''' <summary>
+    ''' Carries a request to the UI thread: the context's timer fires at once on a pool thread, which
+    ''' hands the work to the UI thread; the caller waits on the context's event.
+    ''' </summary>
+    Private Sub Post(ByVal ctx As Context, ByVal work As Action(Of Context))
+        If Not m_UI.InvokeRequired Then
+            work(ctx)
+            Return
+        End If
+        ctx.evt = New ManualResetEvent(False)
+        ctx.timer = New System.Threading.Timer(Sub(state) m_UI.BeginInvoke(Sub()
+                                                                              Try
+                                                                                  work(ctx)
+                                                                              Finally
+                                                                                  ctx.evt.Set()
+                                                                              End Try
+                                                                          End Sub), Nothing, 0, Timeout.Infinite)
+        ctx.evt.WaitOne(WAIT_MS)
+        ctx.timer.Dispose()
+    End Sub
+
+    Public Function FormExists(ByVal szKey As String) As Boolean Implements IRemotePopup.FormExists
+        Return cTrayMessages.GetInstance.FormExists(szKey)
+    End Function
+
+    Public Function ShowMessage(ByVal szCaption As String, ByVal szAction As String, ByVal szCommand As String, ByVal szKey As String) As String Implements IRemotePopup.ShowMessage
+        Return ShowMessage(szCaption, szAction, szCommand, szKey, "")
+    End Function
+
+    ''' <summary>
+    ''' Returns the key that the popup is shown under: szKey, or a new one where it is empty.
+    ''' </summary>
+    Public Function ShowMessage(ByVal szCaption As String, ByVal szAction As String, ByVal szCommand As String, ByVal szKey As String, ByVal szMainCaption As String) As String Implements IRemotePopup.ShowMessage
+        If String.IsNullOrEmpty(szKey) Then szKey = Guid.NewGuid.ToString
+        Post(New Context With {.Caption = szCaption, .Action = szAction, .Command = szCommand, .Key = szKey, .MainCaption = szMainCaption}, _
+             Sub(c) cTrayMessages.GetInstance.ShowMessage(c.Caption, c.Action, c.Command, c.Key, c.MainCaption))
+        Return szKey
+    End Function
+
+    ''' <summary>
+    ''' Shows the prompt and title until acknowledge_alert closes it; a new alert replaces the old.
+    ''' </summary>
+    Public Sub show_alert(ByVal prompt As String, ByVal title As String)
+        Post(New Context With {.Caption = title, .Action = prompt}, _
+             Sub(c)
+                 If m_frmAlert IsNot Nothing Then m_frmAlert.Close()
+                 m_frmAlert = New Form With {.Text = c.Caption, .TopMost = True, .ClientSize = New Size(360, 90), .StartPosition = FormStartPosition.CenterScreen, .ControlBox = False}
+                 m_frmAlert.Controls.Add(New Label With {.Text = c.Action, .Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleCenter})
+                 m_frmAlert.Show()
+             End Sub)
+    End Sub
+
+    Public Sub acknowledge_alert(ByVal unload_only As Boolean)
+        Post(New Context, Sub(c)
+                              If m_frmAlert IsNot Nothing Then m_frmAlert.Close()
+                              m_frmAlert = Nothing
+                          End Sub)
+    End Sub
+
+    Public Sub ShowContract(ByVal lContract As Integer, ByVal szContractType As String, ByVal dExpiration As Date, ByVal szCustNo As String, ByVal szRedundancyFilePath As String)
+        Post(New Context With {.Caption = "Contract", .Action = "Contract: " & lContract & vbCrLf & "Type: " & szContractType & vbCrLf & _
+                "Expires: " & dExpiration.ToShortDateString & vbCrLf & "Customer: " & szCustNo & vbCrLf & "Redundancy file: " & szRedundancyFilePath}, _
+             Sub(c) torteBex.cMsgBox.Msg(c.Action, MsgBoxStyle.Information, c.Caption))
+    End Sub
+
+End Class
+
+#End Region
 
 #Region "Context Class for form"
 

@@ -105,8 +105,8 @@ Public NotInheritable Class cScheduling
             ' Paths below are built by plain concatenation. For example, "C:\Tools" becomes
             ' "C:\Tools\", so the copy goes to "C:\Tools\sched.ini" rather than
             ' "C:\Toolssched.ini".
-            If Not m_szToolsDir.EndsWith("\") Then
-                m_szToolsDir += "\"
+            If Not m_szToolsDir.EndsWith(Path.DirectorySeparatorChar) Then
+                m_szToolsDir += Path.DirectorySeparatorChar
             End If
 
             ' save the tools directory to the user settings for next time
@@ -200,8 +200,8 @@ Public NotInheritable Class cScheduling
 		Dim userConfig As New ini4(ScheduleConfig.GetUserFile)
 		' Falls back to the temp path when the user file lacks the key.
 		m_szToolsDir = userConfig.GetString(S_TOOLSDIR, K_DIR, GetTempPath)
-		If Not m_szToolsDir.EndsWith("\") Then
-			m_szToolsDir += "\"
+		If Not m_szToolsDir.EndsWith(Path.DirectorySeparatorChar) Then
+			m_szToolsDir += Path.DirectorySeparatorChar
 		End If
 
 		' c-103-2008-serversAndPowershell

@@ -1,4 +1,4 @@
-Imports gardeTix.IPlugin
+Imports gardeTix
 Imports System.ServiceProcess
 
 ''' <summary>

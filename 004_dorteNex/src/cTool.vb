@@ -1,5 +1,5 @@
 Imports ixroRen.zalberixUtils
-Imports gardeTix.ITool
+Imports gardeTix
 Imports Microsoft.Win32
 Imports System.ComponentModel
 Imports dorteNexuler
@@ -124,7 +124,7 @@ Imports ixroRen.FileSystem
         End Get
     End Property
 
-    Public Function GetNextScheduled() As Date
+    Public Function GetNextScheduled() As Date Implements ITool.GetNextScheduled
 
     End Function
 

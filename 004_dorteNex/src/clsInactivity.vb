@@ -11,7 +11,7 @@ Imports System.Windows.Forms
     ProgId("dorteNex.clsInactivity")> _
 Public Class clsInactivity
 
-	Private m_Inactivity As cInactivity
+	Private m_Inactivity As New cInactivity
 
 	Public Function LastActivitySeconds() As Integer
 		Return m_Inactivity.LastActivitySeconds
