@@ -307,13 +307,41 @@ Public Module pelrobexDotNetLib
     '                                                    *
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''
     Public Function FindProcess(ByVal szName As String) As Integer
+        Try
+            ' a file name such as "C:\Tools\notepad.exe" is looked up as the process "notepad"
+            szName = FileNamePart(FNP.NAMEEXT, szName)
+            If LCase(FileNamePart(FNP.EXT, szName)) = ".exe" Then szName = FileNamePart(FNP.NAME, szName)
+            Return If(Process.GetProcessesByName(szName).Length > 0, 1, 0)
+        Catch ex As Exception
+            Return Marshal.GetHRForException(ex)
+        End Try
     End Function
 
 #End Region
 
 #Region " Testing "
 
+    ''' <summary>
+    ''' Opens szFile as file number f, the mode by its first letter: "r" or "i" Input, "w" or "o"
+    ''' Output, "a" Append, "b" Binary. Returns 0, or the error number with f 0. The number is one of
+    ''' this library's VB file numbers (FileOpen keeps them per assembly).
+    ''' </summary>
     Public Function alaOpenFile(ByRef szFile As String, ByRef szMode As String, ByRef f As Integer) As Integer
+        Dim nMode As OpenMode
+        Select Case LCase(Left(szMode, 1))
+            Case "w", "o" : nMode = OpenMode.Output
+            Case "a" : nMode = OpenMode.Append
+            Case "b" : nMode = OpenMode.Binary
+            Case Else : nMode = OpenMode.Input
+        End Select
+        Try
+            f = FreeFile()
+            FileOpen(f, szFile, nMode)
+            Return 0
+        Catch ex As Exception
+            f = 0
+            Return Err.Number
+        End Try
     End Function
 
 #End Region
@@ -460,11 +488,11 @@ Public Module pelrobexDotNetLib
                 If (i > 0) Then
                     ' found second colon, increment 1 to include it in length of left part
                     nLeft = szBuf.Length - szBuf.Substring(i + 1).Length
-                    ' find end of host
-                    j = szBuf.LastIndexOf("/"c)
+                    ' find end of host: the first slash after the port, which stays with the path
+                    j = szBuf.IndexOf("/"c, i)
                     If (j > 0) Then
-                        ' found end of host, increment by 1 to include it in length of left part
-                        nLen = szBuf.Length - szBuf.Substring(j + 1).Length
+                        ' found end of host, the port ends before the slash
+                        nLen = j
                     Else
                         ' With no slash, the port runs to the end of the string.
                         nLen = szBuf.Length
@@ -530,20 +558,86 @@ Public Module pelrobexDotNetLib
         End If
     End Sub
 
+    ''' <summary>
+    ''' E.g. for "www.Example.com/Dir/Page.htm": URL "http://www.Example.com/dir/page.htm" (the
+    ''' address's own protocol and port kept), DOMAIN "Example.com", HOST "www.Example.com", TLD
+    ''' "com", MLD "Example", FTP and SSL the URL as ftp:// and https://. An IP address is its own
+    ''' domain, with no TLD or MLD.
+    ''' </summary>
     Public Function FormatURL(ByVal pszAddress As String, ByVal pFormatType As FA) As String
+        Dim szHost As String = ""
+        Dim szPath As String = ""
+        Dim szPage As String = ""
+        Dim szPathPage As String = ""
+        Dim szProtocol As String = ""
+        Dim szPort As String = ""
+
+        SplitURL(pszAddress, szHost, szPath, szPage, szPathPage, szProtocol, szPort)
+        Dim aszLevels() As String = If(IsIp(szHost), New String() {szHost}, szHost.Split("."c))
+        Dim nLevels As Integer = aszLevels.Length
+
+        Select Case pFormatType
+            Case FA.URL
+                If (szProtocol = "") Then szProtocol = "http"
+                If (szPort <> "") Then szHost = String.Concat(szHost, ":", szPort)
+                Return String.Concat(szProtocol, "://", szHost, "/", szPathPage)
+            Case FA.DOMAIN
+                Return If(nLevels > 1, String.Concat(aszLevels(nLevels - 2), ".", aszLevels(nLevels - 1)), szHost)
+            Case FA.HOST
+                Return szHost
+            Case FA.TLD
+                Return If(nLevels > 1, aszLevels(nLevels - 1), "")
+            Case FA.MLD
+                Return If(nLevels > 1, aszLevels(nLevels - 2), "")
+            Case FA.FTP
+                Return String.Concat("ftp://", szHost, "/", szPathPage)
+            Case FA.SSL
+                Return String.Concat("https://", szHost, "/", szPathPage)
+        End Select
+        Return ""
     End Function
 
 #End Region
 
 #Region " File Name Parts "
 
+    ''' <summary>
+    ''' E.g. for "C:\dir\name.ext": DRV "C:", PATH "\dir\", DRVPATH "C:\dir\", NAME "name", EXT
+    ''' ".ext", NAMEEXT "name.ext", ALLBUTEXT "C:\dir\name". "\" and "/" both end a folder; with
+    ''' NODELIM the folder's trailing delimiter is left off ("C:\dir").
+    ''' </summary>
     Public Function FileNamePart(ByVal nPart As FNP, ByVal szFile As String) As String
+        Dim szPart As String
+        ' szFile(0 To nDrv - 1) is the drive, szFile(nName) starts the name and szFile(nDot) the
+        ' extension
+        Dim nDrv As Integer = If(szFile.Length > 1 AndAlso szFile.Chars(1) = ":"c, 2, 0)
+        Dim nName As Integer = Math.Max(szFile.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1, nDrv)
+        Dim nDot As Integer = szFile.LastIndexOf("."c)
+        If (nDot < nName) Then nDot = szFile.Length
+
+        Select Case nPart And Not FNP.NODELIM
+            Case FNP.DRV : szPart = szFile.Substring(0, nDrv)
+            Case FNP.PATH : szPart = szFile.Substring(nDrv, nName - nDrv)
+            Case FNP.DRVPATH : szPart = szFile.Substring(0, nName)
+            Case FNP.NAME : szPart = szFile.Substring(nName, nDot - nName)
+            Case FNP.EXT : szPart = szFile.Substring(nDot)
+            Case FNP.NAMEEXT : szPart = szFile.Substring(nName)
+            Case FNP.ALLBUTEXT : szPart = szFile.Substring(0, nDot)
+            Case Else : szPart = ""
+        End Select
+        If ((nPart And FNP.NODELIM) = FNP.NODELIM AndAlso (szPart.EndsWith("\") OrElse szPart.EndsWith("/"))) Then
+            szPart = szPart.Remove(szPart.Length - 1)
+        End If
+        Return szPart
     End Function
 
 #End Region
 
+    ''' <summary>
+    ''' Copies the rest of FromStream, from its current position, to ToStream.
+    ''' </summary>
     Public Sub CopyData(ByVal FromStream As System.IO.Stream, ByVal ToStream As System.IO.Stream)
-
+        FromStream.CopyTo(ToStream)
     End Sub
 End Module
 
