@@ -1,5 +1,5 @@
 ''' <summary>
-''' Runs the example named by the first argument: colorbutton, valbevo.
+''' Runs the example named by the first argument: colorbutton, valbevo, albevex.
 ''' </summary>
 Module Program
 
@@ -11,8 +11,10 @@ Module Program
                 ColorButtonExample.Run()
             Case "valbevo"
                 ValbeVoExample.Run(args.Skip(1).ToArray)
+            Case "albevex"
+                AlbeVexExample.Run(args.Skip(1).ToArray)
             Case Else
-                Console.WriteLine("usage: examples.exe colorbutton | valbevo COMMAND")
+                Console.WriteLine("usage: examples.exe colorbutton | valbevo COMMAND | albevex URL FILE")
         End Select
     End Sub
 

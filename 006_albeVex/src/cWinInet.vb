@@ -8,6 +8,17 @@ Public NotInheritable Class cWinInet
     ' error levels
     Const SOCKET_ERROR = -1
     ''' <summary>
+    ''' WinInet error codes, returned by the GET, POST and PUT members where no HTTP answer came.
+    ''' </summary>
+    Const ERROR_INTERNET_TIMEOUT = 12002
+    Const ERROR_INTERNET_NAME_NOT_RESOLVED = 12007
+    Const ERROR_INTERNET_CANNOT_CONNECT = 12029
+    Const ERROR_INTERNET_CONNECTION_ABORTED = 12030
+    Const ERROR_INTERNET_SECURITY_CHANNEL_ERROR = 12157
+    Const HTTP_STATUS_OK = 200
+    Const FORM_HEADER = "Content-Type: application/x-www-form-urlencoded"
+    Const PING_TIMEOUT = 3000
+    ''' <summary>
     ''' The low byte is the major version and the high byte the minor, so &amp;H202 requests Winsock
     ''' 2.2.
     ''' </summary>
@@ -166,7 +177,8 @@ Public NotInheritable Class cWinInet
         'a valid connection to the Internet.
     End Function
 
-    ' status callback with generic data parameters
+    ' status callback with generic data parameters: after each request the HTTP status or error
+    ' code, the URL and the count of bytes received; a Winsock error code and its text
     Public Event Status(ByRef code As Integer, ByRef data1 As Object, _
         ByRef data2 As Object, ByRef data3 As Object)
 
@@ -174,80 +186,191 @@ Public NotInheritable Class cWinInet
     Private _eLog As cLog
 
 
-    ' retrieve a URL directly to a file!
+    ''' <summary>
+    ''' Sends one request and reads the whole answer into response. A URL without a scheme takes
+    ''' http://, or https:// when bSSL. Returns the HTTP status code, or a WinInet error code where
+    ''' no answer came.
+    ''' </summary>
+    Private Function SendRequest(ByVal szMethod As String, ByVal url As String, ByVal bSSL As Boolean, ByVal data() As Byte, _
+        ByVal szHeader As String, ByVal user As String, ByVal pass As String, ByRef response() As Byte) As Integer
+        Dim resp As Net.HttpWebResponse
+        response = New Byte() {}
+        If url.IndexOf("://") < 0 Then url = If(bSSL, "https://", "http://") & url
+        Dim req As Net.HttpWebRequest = Net.WebRequest.Create(url)
+        req.Method = szMethod
+        If user <> "" Then req.Headers("Authorization") = "Basic " & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(user & ":" & pass))
+        For Each szLine As String In szHeader.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+            Dim szName As String = szLine.Split(":"c)(0).Trim, szValue As String = szLine.Substring(szLine.IndexOf(":") + 1).Trim
+            ' restricted headers such as Content-Type are set through their properties
+            If Net.WebHeaderCollection.IsRestricted(szName) Then CallByName(req, szName.Replace("-", ""), CallType.Let, szValue) Else req.Headers(szName) = szValue
+        Next
+        Try
+            If data IsNot Nothing Then
+                Using oStream As IO.Stream = req.GetRequestStream()
+                    oStream.Write(data, 0, data.Length)
+                End Using
+            End If
+            resp = req.GetResponse()
+        Catch ex As Net.WebException When ex.Response IsNot Nothing
+            resp = ex.Response
+        Catch ex As Net.WebException
+            Select Case ex.Status
+                Case Net.WebExceptionStatus.NameResolutionFailure : SendRequest = ERROR_INTERNET_NAME_NOT_RESOLVED
+                Case Net.WebExceptionStatus.ConnectFailure : SendRequest = ERROR_INTERNET_CANNOT_CONNECT
+                Case Net.WebExceptionStatus.Timeout : SendRequest = ERROR_INTERNET_TIMEOUT
+                Case Net.WebExceptionStatus.SecureChannelFailure, Net.WebExceptionStatus.TrustFailure : SendRequest = ERROR_INTERNET_SECURITY_CHANNEL_ERROR
+                Case Else : SendRequest = ERROR_INTERNET_CONNECTION_ABORTED
+            End Select
+            RaiseEvent Status(SendRequest, url, 0, Nothing)
+            Exit Function
+        End Try
+        Using resp
+            Dim oBody As New IO.MemoryStream
+            resp.GetResponseStream().CopyTo(oBody)
+            response = oBody.ToArray
+            SendRequest = resp.StatusCode
+        End Using
+        RaiseEvent Status(SendRequest, url, response.Length, Nothing)
+    End Function
+
+    ' retrieve a URL directly to a file! the file is written only when the answer is 200 OK
     Public Function GetURLAsFile(ByVal url As String, ByVal szFileName As String) As Integer
+        Dim data() As Byte = Nothing
+        GetURLAsFile = SendRequest("GET", url, False, Nothing, "", "", "", data)
+        If GetURLAsFile = HTTP_STATUS_OK Then IO.File.WriteAllBytes(szFileName, data)
     End Function
 
     ' stream from the web into a string
     Public Function getURLAsBuffer(ByVal url As String, ByRef szBuffer As String) As Integer
+        Dim data() As Byte = Nothing
+        getURLAsBuffer = SendRequest("GET", url, False, Nothing, "", "", "", data)
+        szBuffer = Text.Encoding.UTF8.GetString(data)
+    End Function
+
+    Private Function PostBuffer(ByVal url As String, ByVal bSSL As Boolean, ByVal szPostData As String, ByRef buffer As String, ByVal szHeader As String) As Integer
+        Dim data() As Byte = Nothing
+        PostBuffer = SendRequest("POST", url, bSSL, Text.Encoding.UTF8.GetBytes(szPostData & ""), szHeader & "", "", "", data)
+        buffer = Text.Encoding.UTF8.GetString(data)
+    End Function
+
+    Private Function PutFile(ByVal url As String, ByVal bSSL As Boolean, ByVal szFileName As String, ByVal user As String, ByVal pass As String) As Integer
+        Return SendRequest("PUT", url, bSSL, IO.File.ReadAllBytes(szFileName), "", user, pass, Nothing)
     End Function
 
 
     ' the order is InitWinSock2, HostName, SocketsCleanup
     Public Function HostName() As String
+        Return Net.Dns.GetHostName()
     End Function
 
-    ' Return true iff the winsock initializes properly
+    ' Return true iff the winsock initializes properly: a socket can be opened (nothing is sent)
     Public Function InitWinSock2() As Boolean
+        Try
+            Using oSocket As New Net.Sockets.Socket(Net.Sockets.AddressFamily.InterNetwork, Net.Sockets.SocketType.Dgram, Net.Sockets.ProtocolType.Udp)
+            End Using
+            Return True
+        Catch ex As Net.Sockets.SocketException
+            RaiseEvent Status(ex.ErrorCode, ex.Message, Nothing, Nothing)
+            Return False
+        End Try
     End Function
 
     ' everyone calling InitWinSock2 MUST call SocketsCleanup before the app terminates
     Public Sub SocketsCleanup()
+        ' .NET starts and cleans up Winsock itself and InitWinSock2 keeps no socket open
     End Sub
 
 
     ' returns true IFF we are able to ping host
     Public Function Ping(ByRef host As String) As Boolean
+        Return Ping(host, 0, "")
     End Function
 
     ' ping and return how many milliseconds the host took to respond & its IP address
     Public Function Ping(ByRef host As String, ByRef response_time As Integer, ByRef szIPAddress As String) As Boolean
+        Dim lIP As Net.IPAddress = Nothing
+        If GetHostByName(host, szIPAddress, lIP) <> WSA.WSANOERROR Then Return False
+        Try
+            Using oPing As New Net.NetworkInformation.Ping
+                Dim oReply As Net.NetworkInformation.PingReply = oPing.Send(lIP, PING_TIMEOUT)
+                response_time = oReply.RoundtripTime
+                Return oReply.Status = Net.NetworkInformation.IPStatus.Success
+            End Using
+        Catch ex As Net.NetworkInformation.PingException
+            Return False
+        End Try
     End Function
 
+    ' without a header the data is sent as a form
     Public Function PostUrlAsBuffer(ByVal url As String, ByVal szPostData As String, ByRef buffer As String) As Integer
+        Return PostBuffer(url, False, szPostData, buffer, FORM_HEADER)
     End Function
 
+    ' szHeader holds header lines, as "Name: value", separated by vbCrLf
     Public Function PostUrlAsBuffer(ByVal url As String, ByVal szPostData As String, ByRef buffer As String, ByVal szHeader As String) As Integer
+        Return PostBuffer(url, False, szPostData, buffer, szHeader)
     End Function
 
     Public Function PostUrlAsBufferSSL(ByVal url As String, ByVal szPostData As String, ByRef buffer As String) As Integer
+        Return PostBuffer(url, True, szPostData, buffer, FORM_HEADER)
     End Function
 
     Public Function PostUrlAsBufferSSL(ByVal url As String, ByVal szPostData As String, ByRef buffer As String, ByVal szHeader As String) As Integer
+        Return PostBuffer(url, True, szPostData, buffer, szHeader)
     End Function
 
 
     ' used to delegate SSL
     Public Function PutUrlFromFileSSL(ByRef url As String, ByRef szFileName As String) As Integer
+        Return PutFile(url, True, szFileName, "", "")
     End Function
     ''' <summary>
     ''' Unlike PutUrlFromFile, every argument here is ByRef, so the callee can overwrite the
     ''' caller's variables. Pass copies if they are reused.
     ''' </summary>
     Public Function PutUrlFromFileSSL(ByRef url As String, ByRef szFileName As String, ByRef user As String, ByRef pass As String) As Integer
+        Return PutFile(url, True, szFileName, user, pass)
     End Function
 
     Public Function PutUrlFromFile(ByVal url As String, ByVal szFileName As String) As Integer
+        Return PutFile(url, False, szFileName, "", "")
     End Function
+    ' user and pass go as Basic authorization with the request
     Public Function PutUrlFromFile(ByVal url As String, ByVal szFileName As String, ByVal user As String, ByVal pass As String) As Integer
+        Return PutFile(url, False, szFileName, user, pass)
     End Function
 
     Public Sub New()
     End Sub
 
-    ' tries both the fast and the definitive ways
+    ' tries both the fast and the definitive ways: the fast way asks whether a network interface
+    ' is up; with try_ping, this machine must also answer a ping by its own host name
     Public Function IsOnline(Optional ByRef try_ping As Boolean = False) As Boolean
+        IsOnline = Net.NetworkInformation.NetworkInterface.GetIsNetworkAvailable()
+        If IsOnline AndAlso try_ping Then IsOnline = Ping(HostName())
     End Function
 
-    ' return true if we cannot resolve a host name
+    ' return true if we cannot resolve a host name (this machine's own)
     ' return false if we can resolve a host name
     Public Function IsDNSDown() As Boolean
+        Return GetHostByName(HostName(), "") <> WSA.WSANOERROR
     End Function
 
 
     ' resolve hostname to IP with winsock
     Public Function GetHostByName(ByVal sHostName As String, ByRef sIP As String) As WSA
+        Return GetHostByName(sHostName, sIP, Nothing)
     End Function
+    ' the first IPv4 address, as gethostbyname gives
     Public Function GetHostByName(ByVal sHostName As String, ByRef sIP As String, ByRef lIP As System.Net.IPAddress) As WSA
+        sIP = ""
+        Try
+            lIP = Array.Find(Net.Dns.GetHostAddresses(sHostName), Function(a) a.AddressFamily = Net.Sockets.AddressFamily.InterNetwork)
+        Catch ex As Net.Sockets.SocketException
+            Return ex.SocketErrorCode
+        End Try
+        If lIP Is Nothing Then Return WSA.WSANO_DATA
+        sIP = lIP.ToString
+        Return WSA.WSANOERROR
     End Function
 End Class
