@@ -2,13 +2,14 @@ Imports albeVex
 
 ''' <summary>
 ''' Writes an INI value and reads it back (IniReader and ini4), splits and joins a token list
-''' (CTokens) and formats a URL (pelrobexDotNetLib). The INI file is args(0), or one in the temp
-''' folder.
+''' (CTokens) and formats a URL (pelrobexDotNetLib). Given a URL and a file, it gets the URL with
+''' cWinInet.GetURLAsFile, saves it to the file and prints the HTTP status (or WinInet error code)
+''' and the file's size.
 ''' </summary>
 Module AlbeVexExample
 
     Sub Run(ByVal args() As String)
-        Dim szIni As String = If(args.Length > 0, args(0), IO.Path.Combine(IO.Path.GetTempPath, "albevex_example.ini"))
+        Dim szIni As String = IO.Path.Combine(IO.Path.GetTempPath, "albevex_example.ini")
         Dim aszTokens() As String = Nothing
 
         IniReader.Write(szIni, "Tools", "Dir", "C:\Tools\")
@@ -20,6 +21,12 @@ Module AlbeVexExample
         Console.WriteLine("tokens: {0}, the 2nd {1}, joined again {2}", nTokens, aszTokens(2), CTokens.GetArrayAsTokens(aszTokens, nTokens))
 
         Console.WriteLine("url: {0}, domain {1}", FormatURL("www.Example.com/Dir/Page.htm", FA.URL), FormatURL("www.Example.com/Dir/Page.htm", FA.DOMAIN))
+
+        If args.Length >= 2 Then
+            Dim lStatus As Integer = New cWinInet().GetURLAsFile(args(0), args(1))
+            Console.WriteLine("GET " & args(0) & ": status " & lStatus)
+            If IO.File.Exists(args(1)) Then Console.WriteLine(args(1) & ": " & New IO.FileInfo(args(1)).Length & " bytes")
+        End If
     End Sub
 
 End Module

@@ -14,7 +14,7 @@ Module Program
             Case "albevex"
                 AlbeVexExample.Run(args.Skip(1).ToArray)
             Case Else
-                Console.WriteLine("usage: examples.exe colorbutton | valbevo COMMAND | albevex [INIFILE]")
+                Console.WriteLine("usage: examples.exe colorbutton | valbevo COMMAND | albevex [URL FILE]")
         End Select
     End Sub
 
