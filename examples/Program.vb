@@ -1,5 +1,5 @@
 ''' <summary>
-''' Runs the example named by the first argument: colorbutton, valbevo, albevex.
+''' Runs the example named by the first argument: colorbutton, valbevo, scheduler, albevex.
 ''' </summary>
 Module Program
 
@@ -11,10 +11,12 @@ Module Program
                 ColorButtonExample.Run()
             Case "valbevo"
                 ValbeVoExample.Run(args.Skip(1).ToArray)
+            Case "scheduler"
+                ValbeVoExample.RunRemote(CInt(If(args.Length > 1, args(1), "9095")))
             Case "albevex"
                 AlbeVexExample.Run(args.Skip(1).ToArray)
             Case Else
-                Console.WriteLine("usage: examples.exe colorbutton | valbevo COMMAND | albevex [URL FILE]")
+                Console.WriteLine("usage: examples.exe colorbutton | valbevo COMMAND | scheduler [PORT] | albevex [URL FILE]")
         End Select
     End Sub
 

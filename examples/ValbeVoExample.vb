@@ -18,4 +18,15 @@ Module ValbeVoExample
         Console.WriteLine("popup closed")
     End Sub
 
+    ''' <summary>
+    ''' The remote client: refreshes and shuts down the scheduler running on the port given.
+    ''' </summary>
+    Sub RunRemote(ByVal iPort As Integer)
+        Dim oScheduler As New valbeVo.cScheduler(iPort)
+        oScheduler.Refresh()
+        Console.WriteLine("scheduler on port " & iPort & " refreshed")
+        oScheduler.Shutdown()
+        Console.WriteLine("scheduler on port " & iPort & " shut down")
+    End Sub
+
 End Module

@@ -76,18 +76,14 @@ Public NotInheritable Class cScheduling
         If Not RefreshTools() Then
             ' couldn't find the work directory, so we need to use the schedule config
             ErrHandler.Log("Couldn't find tools directory for scheduler. Running Config")
-            ' RefreshTools() returned False here, so _Tools is empty. A successful import does not
-            ' re-read the tools; the copied file is only picked up on a later refresh. Both paths
-            ' that reach the watcher leave m_szToolsDir in place, and FileSystemWatcher throws
-            ' ArgumentException on a missing directory.
+            ' RefreshTools() returned False here, so _Tools is empty. A successful import re-reads
+            ' the tools from the folder it copied the schedule to.
             If Not InsertToolFile(ScheduleConfig.GetScheduleFile) Then
                 ErrHandler.Log("No scheduled services. Cannot start scheduler.", ErrHandler.LogType.Message)
                 Return
             End If
+            RefreshTools()
         End If
-
-		' need to setup a file watcher on the directory
-		m_ToolWatch = New FileSystemWatcher(m_szToolsDir, "*.ini")
     End Sub
 
     ''' <summary>
@@ -238,6 +234,10 @@ Public NotInheritable Class cScheduling
 			' Duplicate ProgIDs are all added; FindTool returns the first match.
 			_Tools.Add(configureObject)
 		Next szFile
+
+		' need to setup a file watcher on the directory; UnloadTools disposed the last one
+		m_ToolWatch = New FileSystemWatcher(m_szToolsDir, "*.ini")
+		m_ToolWatch.EnableRaisingEvents = True
 		Return True
     End Function
 
@@ -277,7 +277,8 @@ Public NotInheritable Class cScheduling
     Public Sub UnloadTools()
         ErrHandler.Log("Unloading tools", ErrHandler.LogType.Message)
 
-		' Disposes the watcher but keeps the reference. Only LoadTools assigns a new one.
+		' Disposes the watcher but keeps the reference. Each refresh that finds the folder assigns a
+		' new one.
 		If Not m_ToolWatch Is Nothing Then
 			m_ToolWatch.Dispose()
 		End If
