@@ -206,7 +206,7 @@ Module modMain
     ''' Opens the program's help at the topic given.
     ''' </summary>
     Public Sub OpenHelpFile(ByVal iTopic As Integer)
-        Process.Start(IO.Path.Combine(App_Path(), "help", iTopic & ".htm"))
+        Process.Start(IO.Path.Combine(GetAppPath(), "help", iTopic & ".htm"))
     End Sub
 
     ''' <summary>

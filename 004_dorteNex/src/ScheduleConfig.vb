@@ -27,8 +27,11 @@ Module ScheduleConfig
 #End Region
 
 #Region "Files"
+    ''' <summary>
+    ''' The program's folder: where its files ship.
+    ''' </summary>
     Public Function GetAppPath() As String
-        Return Application.StartupPath
+        Return Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location)
     End Function
 
     Public Function GetTempPath() As String
