@@ -1,5 +1,5 @@
 ''' <summary>
-''' Runs the example named by the first argument: colorbutton, valbevo.
+''' Runs the example named by the first argument: colorbutton, valbevo, tortebex.
 ''' </summary>
 Module Program
 
@@ -11,8 +11,10 @@ Module Program
                 ColorButtonExample.Run()
             Case "valbevo"
                 ValbeVoExample.Run(args.Skip(1).ToArray)
+            Case "tortebex"
+                TorteBexExample.Run()
             Case Else
-                Console.WriteLine("usage: examples.exe colorbutton | valbevo COMMAND")
+                Console.WriteLine("usage: examples.exe colorbutton | valbevo COMMAND | tortebex")
         End Select
     End Sub
 

@@ -691,9 +691,10 @@ namespace ColorButton
 		{
 			if (_Active == true)
 			{
+				// Mono raises Click from base.OnMouseUp, so it runs while the state is still Clicked.
+				base.OnMouseUp(e);
 				_State = _States.MouseOver;
 				this.Invalidate();
-				base.OnMouseUp(e);
 			}
 		}
 

@@ -44,6 +44,7 @@
         Me.picIcon.ErrorImage = Nothing
         Me.picIcon.InitialImage = CType(resources.GetObject("picIcon.InitialImage"), System.Drawing.Image)
         Me.picIcon.SizeMode = System.Windows.Forms.PictureBoxSizeMode.AutoSize
+        Me.picIcon.Size = New System.Drawing.Size(32, 32)
         Me.picIcon.Visible = True
         Me.picIcon.Enabled = True
         Me.picIcon.Dock = System.Windows.Forms.DockStyle.None

@@ -1,5 +1,5 @@
 ''' <summary>
-''' One instance per dialog. ShowMessage sizes and places the label, icon and four buttons, then
+''' One instance per dialog. ShowMessage sizes and places the label, icon and captioned buttons, then
 ''' shows the form.
 ''' </summary>
 Friend Class frmMsgBox
@@ -135,14 +135,17 @@ Friend Class frmMsgBox
 
             Me.AcceptButton = Nothing
             For lIndex = 0 To Me.cmdButton.Count - 1
-                ' Only the button whose index equals lData is flagged. A value outside 0 to 3
-                ' flags none.
-                If lIndex = lData Then Me.AcceptButton = CType(Me.cmdButton(lIndex), ColorButton.ColorButton)
+                ' Only the button whose index equals lData is flagged and takes the focus, so Enter
+                ' presses it. A value outside 0 to 3 flags none.
+                If lIndex = lData Then Me.AcceptButton = CType(Me.cmdButton(lIndex), ColorButton.ColorButton) : Me.ActiveControl = Me.cmdButton(lIndex)
             Next
 
         End Set
     End Property
 
+    ''' <summary>
+    ''' The MsgBoxResult of the clicked button's caption.
+    ''' </summary>
     Public ReadOnly Property SelectedButton() As Integer
         Get
             SelectedButton = m_lSelectedButton
@@ -182,8 +185,8 @@ Friend Class frmMsgBox
         Me.lblMessage.Text = sMessage
         lHeight = Me.lblMessage.Top + Me.lblMessage.Height + MSG_GAP + LABEL_NORMAL_GAP
         lIndex = GetSystemMetrics(SM_CYCAPTION)
-        ' This value, not lHeight, sets the window height. It is taken before wrapping, so a
-        ' wrapped label does not enlarge it.
+        ' This value, not lHeight, sets the window height. It is taken before wrapping; below,
+        ' it grows to hold the row of buttons if that is lower.
         EstimatedMsgHeight = lIndex + MSG_GAP * 2 + lHeight + LABEL_GAP + CType(Me.cmdButton(0), ColorButton.ColorButton).Height
 
 
@@ -240,6 +243,8 @@ Friend Class frmMsgBox
             If (System.IO.File.Exists(sImage)) Then
 
                 picIcon.ImageLocation = sImage
+                ' The label starts right of the icon, as the width above allows for.
+                lblMessage.Left = lMargin + MSG_GAP
 
             Else
 
@@ -263,21 +268,27 @@ Friend Class frmMsgBox
             Me.lblMessage.Top = lIndex + MSG_GAP
         End If
 
-        ' Buttons.
-        lTop = picIcon.Top + picIcon.Height + 2 * MSG_GAP
+        ' Buttons, below the icon and below the label's last line.
+        lTop = Math.Max(picIcon.Top + picIcon.Height, lblMessage.Top + lblMessage.Height) + 2 * MSG_GAP
 
         If lTop = 0 Then lTop = 2 * MSG_GAP + 2 * BUTTON_GAP
 
-        ' Centres all four buttons, 4*75 + 3*7 = 321 wide. For lWidth 300, (300 - 321) / 2 = -10.5
-        ' rounds to -10 on assignment, and the next line replaces it with lMargin.
-        lIndex = (lWidth - (lHButtons * (Me.cmdButton.Count) + BUTTON_GAP * (Me.cmdButton.Count - 1))) / 2
+        ' Centres the buttons that have a caption. Three are 3*75 + 2*7 = 239 wide, so for lWidth
+        ' 300 they start at (300 - 239) / 2 = 30.5, rounded to 30 on assignment. A negative start
+        ' is replaced with lMargin.
+        lIndex = (lWidth - (lHButtons * (m_sButtonText.Length) + BUTTON_GAP * (m_sButtonText.Length - 1))) / 2
 
         lIndex = IIf(lIndex < 0, lMargin, lIndex)
 
         For Each oButton As ColorButton.ColorButton In cmdButton
 
+            ' Only the buttons cMsgBox gave a caption are shown. One flagged in ButtonsUnload is
+            ' also the form's CancelButton, so Escape presses it.
+            oButton.Visible = cmdButton.IndexOf(oButton) < m_sButtonText.Length
+            If cmdButton.IndexOf(oButton) >= m_sButtonText.Length Then Continue For
+            oButton.Text = m_sButtonText(cmdButton.IndexOf(oButton))
+            If m_bButtonsUnload(cmdButton.IndexOf(oButton)) Then Me.CancelButton = oButton
             oButton.BorderWidth = 2
-            oButton.Visible = True
             oButton.Left = lIndex
             oButton.Top = IIf(lTop < 0, 20, lTop)
             oButton.BackColor = SystemColors.Control
@@ -291,6 +302,7 @@ Friend Class frmMsgBox
             lHeight = MAX_HEIGHT
         End If
 
+        EstimatedMsgHeight = Math.Max(EstimatedMsgHeight, lTop + cmd0.Height + MSG_GAP + Me.Height - Me.ClientSize.Height)
         If EstimatedMsgHeight > MAX_HEIGHT Then
             EstimatedMsgHeight = MAX_HEIGHT
         End If
@@ -308,6 +320,9 @@ Friend Class frmMsgBox
 
     Private Sub cmdButton_ClickEvent(ByVal eventSender As System.Object, _
          ByVal eventArgs As System.EventArgs) Handles cmd0.Click, cmd1.Click, cmd2.Click, cmd3.Click
+
+        ' The caption names the MsgBoxResult ("OK" is Ok, so case is ignored).
+        m_lSelectedButton = [Enum].Parse(GetType(MsgBoxResult), CType(eventSender, ColorButton.ColorButton).Text, True)
 
         ' Mid from the fourth character turns "cmd2" into 2, so renaming a button breaks its
         ' index.
