@@ -4,7 +4,8 @@ Imports albeVex
 ''' Writes an INI value and reads it back (IniReader and ini4), splits and joins a token list
 ''' (CTokens) and formats a URL (pelrobexDotNetLib). Given a URL and a file, it gets the URL with
 ''' cWinInet.GetURLAsFile, saves it to the file and prints the HTTP status (or WinInet error code)
-''' and the file's size.
+''' and the file's size. Writes a registry value and reads it back (cRegistry), and reads a setting
+''' written to ELDEFEN.INI in a temporary Windows folder (cSettings).
 ''' </summary>
 Module AlbeVexExample
 
@@ -21,6 +22,15 @@ Module AlbeVexExample
         Console.WriteLine("tokens: {0}, the 2nd {1}, joined again {2}", nTokens, aszTokens(2), CTokens.GetArrayAsTokens(aszTokens, nTokens))
 
         Console.WriteLine("url: {0}, domain {1}", FormatURL("www.Example.com/Dir/Page.htm", FA.URL), FormatURL("www.Example.com/Dir/Page.htm", FA.DOMAIN))
+
+        Dim oReg As New cRegistry
+        oReg(cRegistry.EHive.HKEY_CURRENT_USER, "Software\AlbeVexExample", "Interval", cRegistry.EReg.REG_DWORD, 0) = 15
+        Console.WriteLine("registry HKCU\Software\AlbeVexExample Interval={0}", oReg(cRegistry.EHive.HKEY_CURRENT_USER, "Software\AlbeVexExample", "Interval", cRegistry.EReg.REG_DWORD, 0))
+        oReg.DeleteKey()
+
+        Environment.SetEnvironmentVariable("windir", IO.Path.GetTempPath)
+        IniReader.Write(cSettings.EldefenINI, "Settings", "ClientID", "C-1042")
+        Console.WriteLine("setting {0}: [Settings] ClientID={1}", cSettings.EldefenINI, cSettings.GetcSettings.ClientID)
 
         If args.Length >= 2 Then
             Dim lStatus As Integer = New cWinInet().GetURLAsFile(args(0), args(1))

@@ -365,7 +365,8 @@ Public Module pelrobexDotNetLib
     End Function
 
     Public Function GetCustomerNumber() As String
-
+        ' the customer's ClientID in ELDEFEN.INI
+        Return cSettings.GetcSettings.ClientID
     End Function
 
 #Region " String Token Handling "

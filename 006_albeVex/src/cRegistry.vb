@@ -263,10 +263,10 @@ Public NotInheritable Class cRegistry
     'Public property Machine
     Public Property Machine() As String
         Get
-
+            Return m_sMachine
         End Get
         Set(ByVal Value As String)
-
+            m_sMachine = Value
         End Set
     End Property
 
@@ -275,9 +275,29 @@ Public NotInheritable Class cRegistry
     'Routine for determining if a key or value exists
     Public ReadOnly Property KeyExists() As Boolean
         Get
-
+            Dim oKey As RegistryKey = pOpenKey(False)
+            If oKey Is Nothing Then Return False
+            oKey.Close()
+            Return True
         End Get
     End Property
+
+    ''' <summary>
+    ''' The root key of ClassKey (EHive numbers are RegistryHive's), on Machine when one is named.
+    ''' Mono has no remote registry: there OpenRemoteBaseKey fails as the platform does.
+    ''' </summary>
+    Private Function pBaseKey() As RegistryKey
+        If String.IsNullOrEmpty(m_sMachine) Then Return RegistryKey.OpenBaseKey(CType(m_hClassKey, RegistryHive), RegistryView.Default)
+        Return RegistryKey.OpenRemoteBaseKey(CType(m_hClassKey, RegistryHive), m_sMachine)
+    End Function
+
+    ''' <summary>
+    ''' SectionKey opened under ClassKey, Nothing when it is missing.
+    ''' </summary>
+    Private Function pOpenKey(ByVal bWritable As Boolean) As RegistryKey
+        If String.IsNullOrEmpty(m_sSectionKey) Then Return pBaseKey()
+        Return pBaseKey().OpenSubKey(m_sSectionKey, bWritable)
+    End Function
 
     '***************************************************************************
     'Routines for managing Registry Keys
@@ -286,47 +306,110 @@ Public NotInheritable Class cRegistry
     '***************************************************************************
     'Routine for creating a new Registry key
     Public Function CreateKey() As Boolean
-
+        Try
+            pBaseKey().CreateSubKey(m_sSectionKey).Close()
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
     '***************************************************************************
     'Routine for Deleting a Registry key
     Public Function DeleteKey() As Boolean
-
+        ' like RegDeleteKey, False for a missing key or one that still has subkeys
+        Try
+            pBaseKey().DeleteSubKey(m_sSectionKey)
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
     '***************************************************************************
     'Routine for Deleting a Registry value
     Public Function DeleteValue() As Boolean
-
+        Try
+            Using oKey As RegistryKey = pOpenKey(True)
+                oKey.DeleteValue(m_sValueKey)
+            End Using
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
     'Return/Set a value for a given key / value pair
     Public Property Value() As Object
         Get
-
+            ' a missing key or value gives DefaultProp
+            m_vValue = Nothing
+            Using oKey As RegistryKey = pOpenKey(False)
+                If oKey IsNot Nothing Then m_vValue = oKey.GetValue(m_sValueKey, Nothing, RegistryValueOptions.DoNotExpandEnvironmentNames)
+            End Using
+            If m_vValue Is Nothing Then Return m_vDefault
+            Select Case m_eValueType
+                Case EReg.REG_DWORD
+                    Return CInt(m_vValue)
+                Case EReg.REG_DWORD_BIG_ENDIAN
+                    ' Windows gives a type 5 value as its four bytes
+                    If TypeOf m_vValue Is Byte() Then m_vValue = BitConverter.ToInt32(m_vValue, 0)
+                    Return SwapEndian(CInt(m_vValue))
+                Case EReg.REG_SZ
+                    Return CStr(m_vValue)
+                Case EReg.REG_EXPAND_SZ
+                    ' expanded here, as ExpandEnvironmentStrings would (Mono's registry loses text after a %name%)
+                    Return Environment.ExpandEnvironmentVariables(CStr(m_vValue))
+            End Select
+            Return m_vValue
         End Get
         Set(ByVal vData As Object)
-
+            ' SectionKey is made as needed
+            Using oKey As RegistryKey = If(String.IsNullOrEmpty(m_sSectionKey), pBaseKey(), pBaseKey().CreateSubKey(m_sSectionKey))
+                Select Case m_eValueType
+                    Case EReg.REG_DWORD
+                        oKey.SetValue(m_sValueKey, CInt(vData), RegistryValueKind.DWord)
+                    Case EReg.REG_DWORD_BIG_ENDIAN
+                        ' RegistryValueKind has no type 5: the swapped Integer holds the big-endian bytes
+                        oKey.SetValue(m_sValueKey, SwapEndian(CInt(vData)), RegistryValueKind.DWord)
+                    Case EReg.REG_SZ, EReg.REG_EXPAND_SZ
+                        oKey.SetValue(m_sValueKey, CStr(vData), CType(m_eValueType, RegistryValueKind))
+                    Case Else
+                        ' REG_BINARY (Byte()), REG_MULTI_SZ (String()) and REG_NONE carry RegistryValueKind's numbers
+                        oKey.SetValue(m_sValueKey, vData, CType(m_eValueType, RegistryValueKind))
+                End Select
+            End Using
         End Set
     End Property
 
     '***************************************************************************
     'Routine for retrieving Key Values in the given Key / Section            *
     Public Function EnumerateValues(ByRef sKeyNames() As String, ByRef iKeyCount As Integer) As Boolean
-
+        Using oKey As RegistryKey = pOpenKey(False)
+            If oKey Is Nothing Then Return False
+            sKeyNames = oKey.GetValueNames
+        End Using
+        iKeyCount = sKeyNames.Length
+        Return True
     End Function
     '***************************************************************************
     'Routine for retrieving Sub Keys in the given Key / Section
     Public Function EnumerateSections(ByRef sSect() As String, _
                                         ByRef iSectCount As Integer) As Boolean
-
+        Using oKey As RegistryKey = pOpenKey(False)
+            If oKey Is Nothing Then Return False
+            sSect = oKey.GetSubKeyNames
+        End Using
+        iSectCount = sSect.Length
+        Return True
     End Function
 
     '************************************************************************************************
     'Routine for setting the Class Key value for easy referece of the base key
     Private Sub pSetClassValue(ByVal sValue As String)
-
+        m_hClassKey = EHive.HKEY_CLASSES_ROOT
+        m_eValueType = EReg.REG_SZ
+        Value = sValue
     End Sub
     '************************************************************************************************
     'Routine ot create EXE association to the registry
@@ -340,79 +423,108 @@ Public NotInheritable Class cRegistry
             Optional ByVal bSupportInstall As Boolean = False, _
             Optional ByVal sInstallMenuText As String = Nothing, _
             Optional ByVal lDefaultIconIndex As Integer = -1)
-
+        ' .ext names the class; the class has its description, icon and shell verbs
+        If Not sExePath.StartsWith("""") Then sExePath = """" & sExePath & """"
+        m_sValueKey = ""
+        m_sSectionKey = "." & sAssociation
+        pSetClassValue(sClassName)
+        m_sSectionKey = sClassName
+        pSetClassValue(sClassDescription)
+        CreateAdditionalEXEAssociations(sClassName, "open", sOpenMenuText, sExePath & " ""%1""")
+        If bSupportPrint Then CreateAdditionalEXEAssociations(sClassName, "print", sPrintMenuText, sExePath & " /p ""%1""")
+        If bSupportInstall Then CreateAdditionalEXEAssociations(sClassName, "add", If(sInstallMenuText, "&Install " & sAssociation), sExePath & " /a ""%1""")
+        If bSupportNew Then
+            m_sSectionKey = "." & sAssociation & "\ShellNew"
+            m_sValueKey = "NullFile"
+            pSetClassValue("")
+            m_sValueKey = ""
+        End If
+        If lDefaultIconIndex > -1 Then
+            m_sSectionKey = sClassName & "\DefaultIcon"
+            pSetClassValue(sExePath & "," & lDefaultIconIndex)
+        End If
     End Sub
 
     '************************************************************************************************
     'Routine to create additional EXE association
     Public Sub CreateAdditionalEXEAssociations(ByVal sClassName As String, ByVal ParamArray vItems() As Object)
-
+        ' vItems runs in threes: verb, menu text, command
+        m_sValueKey = ""
+        For i As Integer = 0 To vItems.Length - 3 Step 3
+            m_sSectionKey = sClassName & "\shell\" & vItems(i)
+            pSetClassValue(vItems(i + 1))
+            m_sSectionKey &= "\command"
+            pSetClassValue(vItems(i + 2))
+        Next
     End Sub
     '
     'Property to set or retrieve the registry value type
     Public Property ValueType() As EReg
         Get
-
+            Return m_eValueType
         End Get
         Set(ByVal eReg As EReg)
-
+            m_eValueType = eReg
         End Set
     End Property
 
     'Property to set or retrieve the Class Key
     Public Property ClassKey() As EHive
         Get
-
+            Return m_hClassKey
         End Get
         Set(ByVal vData As EHive)
-
+            m_hClassKey = vData
         End Set
     End Property
     '
     'Property to set or retrieve the Section Key
     Public Property SectionKey() As String
         Get
-
+            Return m_sSectionKey
         End Get
         Set(ByVal sSectionKey As String)
-
+            m_sSectionKey = sSectionKey
         End Set
     End Property
 
     'Return/Set a value for a given key / value pair
     Default Public Property ValueEx(ByVal ClassKey As EHive, ByVal SectionKey As String, ByVal ValueKey As String, ByVal ValueType As EReg, ByVal DefaultVal As Object) As Object
         Get
-
+            Me.ClassKey = ClassKey : Me.SectionKey = SectionKey : Me.ValueKey = ValueKey
+            Me.ValueType = ValueType : Me.DefaultProp = DefaultVal
+            Return Value
         End Get
         Set(ByVal vData As Object)
-
-
+            Me.ClassKey = ClassKey : Me.SectionKey = SectionKey : Me.ValueKey = ValueKey
+            Me.ValueType = ValueType : Me.DefaultProp = DefaultVal
+            Value = vData
         End Set
     End Property
 
     'Property to set or retrieve the Value Key
     Public Property ValueKey() As String
         Get
-
+            Return m_sValueKey
         End Get
         Set(ByVal sValueKey As String)
-
+            m_sValueKey = sValueKey
         End Set
     End Property
 
     'Property to set or retrieve the default value
     Public Property DefaultProp() As Object
         Get
-
+            Return m_vDefault
         End Get
         Set(ByVal vDefault As Object)
-
+            m_vDefault = vDefault
         End Set
     End Property
 
     Private Function SwapEndian(ByVal dw As Integer) As Integer
-
-
+        ' byte order reversed, e.g. &H12345678 to &H78563412
+        Return (dw << 24) Or ((dw And &HFF00) << 8) Or ((dw >> 8) And &HFF00) Or ((dw >> 24) And &HFF)
     End Function
 
 
@@ -420,7 +532,8 @@ Public NotInheritable Class cRegistry
     'Name		:DeleteValueEx()
     'Description:Delete the given value from the regsitry.
     Public Sub DeleteValueEx(ByVal ClassKey As EHive, ByVal SectionKey As String, ByVal ValueKey As String)
-
+        Me.ClassKey = ClassKey : Me.SectionKey = SectionKey : Me.ValueKey = ValueKey
+        DeleteValue()
     End Sub
 
 
