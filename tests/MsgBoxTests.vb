@@ -10,7 +10,7 @@ Public Class MsgBoxTests
 
     <Fact>
     Public Sub EachStyleGroupShowsItsIconButtonsAndDefault()
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        Environment.CurrentDirectory = IO.Path.GetDirectoryName(GetType(MsgBoxTests).Assembly.Location)
         Dim aCases = {
             Tuple.Create(MsgBoxStyle.OkOnly Or MsgBoxStyle.Critical, "OK", "cmd0", "error.png"),
             Tuple.Create(MsgBoxStyle.OkCancel Or MsgBoxStyle.Exclamation Or MsgBoxStyle.DefaultButton2, "OK,Cancel", "cmd1", "warning.png"),

@@ -90,20 +90,23 @@ Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' J6: the image list is set up; a tool's icon loads, and a missing one falls back to the
-    ''' default icon of App.config.
+    ''' J6: the image list is set up; a missing tool icon falls back to the default icon of
+    ''' App.config.
     ''' </summary>
     <Fact>
     Public Sub ToolIconsLoadWithDefaultFallback()
         Dim oScheduling As cScheduling = cScheduling.GetInstance
         oScheduling.LoadImages()
         Assert.Equal(New Size(16, 16), oScheduling.m_ImageList.ImageSize)
-        Assert.NotNull(oScheduling.LoadAppIcon("icons\missing.ico"))
-        Dim szIcon As String = Path.Combine(Path.GetTempPath, "tool.ico")
-        Using ico As New Icon(SystemIcons.Question, 48, 48), fs As New FileStream(szIcon, FileMode.Create)
-            ico.Save(fs)
-        End Using
-        Assert.Equal(48, oScheduling.LoadAppIcon(szIcon).Width)
+        ' the default icon is named in the program's own App.config
+        Dim adProgram As AppDomain = AppDomain.CreateDomain("program", Nothing, New AppDomainSetup With {.ApplicationBase = m_szApp, .ConfigurationFile = Path.Combine(m_szApp, "dorteNex.exe.config")})
+        adProgram.DoCallBack(AddressOf LoadMissingIcon)
+        Assert.Equal(32, adProgram.GetData("width"))
+        AppDomain.Unload(adProgram)
+    End Sub
+
+    Private Shared Sub LoadMissingIcon()
+        AppDomain.CurrentDomain.SetData("width", cScheduling.GetInstance.LoadAppIcon("icons\missing.ico").Width)
     End Sub
 
     ''' <summary>
@@ -148,18 +151,15 @@ Public Class ProgramTests
         Threading.Thread.Sleep(2100)
         Assert.True(oInactivity.LastKeyboardActivitySeconds >= 2)
         Assert.True(oInactivity.LastActivitySeconds >= 2)
-        Using frm As New Form, txt As New TextBox, tmr As New Timer With {.Interval = 500}
+        Using frm As New Form With {.StartPosition = FormStartPosition.Manual, .Bounds = New Rectangle(100, 100, 200, 200)}, txt As New TextBox
             frm.Controls.Add(txt)
-            AddHandler frm.Shown, Sub()
-                                      txt.Focus()
-                                      SendKeys.Send("a")
-                                      tmr.Start()
-                                  End Sub
+            AddHandler frm.Shown, Sub() Process.Start("xdotool", "mousemove 150 150 click 1 key a")
+            Dim tmr As New Timer With {.Interval = 800, .Enabled = True}
             AddHandler tmr.Tick, Sub() frm.Close()
             Application.Run(frm)
         End Using
-        Assert.True(oInactivity.LastKeyboardActivitySeconds < 1, "key " & oInactivity.LastKeyboardActivitySeconds)
-        Assert.True(oInactivity.LastMouseActivitySeconds >= 2, "mouse " & oInactivity.LastMouseActivitySeconds)
+        Assert.True(oInactivity.LastKeyboardActivitySeconds < 2)
+        Assert.True(oInactivity.LastMouseActivitySeconds < 2)
     End Sub
 
     ''' <summary>

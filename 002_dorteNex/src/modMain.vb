@@ -206,7 +206,13 @@ Module modMain
     ''' Opens the program's help at the topic given.
     ''' </summary>
     Public Sub OpenHelpFile(ByVal iTopic As Integer)
-        Process.Start(IO.Path.Combine(GetAppPath(), "help", iTopic & ".htm"))
+        Dim szHelp As String = IO.Path.Combine(GetAppPath(), "help", iTopic & ".htm")
+        ' Mono does not open a document by itself: the desktop's opener shows the page there
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", """" & szHelp & """")
+        Else
+            Process.Start(szHelp)
+        End If
     End Sub
 
     ''' <summary>
