@@ -1,5 +1,5 @@
 ''' <summary>
-''' Runs the example named by the first argument: colorbutton, valbevo, scheduler, albevex.
+''' Runs the example named by the first argument: colorbutton, valbevo, scheduler, albevex, gardetix.
 ''' </summary>
 Module Program
 
@@ -15,8 +15,10 @@ Module Program
                 ValbeVoExample.RunRemote(CInt(If(args.Length > 1, args(1), "9095")))
             Case "albevex"
                 AlbeVexExample.Run(args.Skip(1).ToArray)
+            Case "gardetix"
+                GardeTixExample.Run()
             Case Else
-                Console.WriteLine("usage: examples.exe colorbutton | valbevo COMMAND | scheduler [PORT] | albevex [URL FILE]")
+                Console.WriteLine("usage: examples.exe colorbutton | valbevo COMMAND | scheduler [PORT] | albevex [URL FILE] | gardetix")
         End Select
     End Sub
 

@@ -22,6 +22,8 @@ Friend NotInheritable Class CCOMTool
     ''' Constructor
     ''' </summary>
     Public Sub New(ByVal szProgID As String)
+        _COMProgID = szProgID
+        InitObject()
     End Sub
 
     ''' <summary>
@@ -32,9 +34,11 @@ Friend NotInheritable Class CCOMTool
     End Sub
 
     ''' <summary>
-    ''' Always reports True without doing any work.
+    ''' Creates the class that _COMProgID names; CreateObject throws where none fits.
     ''' </summary>
     Private Function InitObject() As Boolean
+        _COMObject = CreateObject(_COMProgID)
+        _COMType = _COMObject.GetType()
 		Return True
     End Function
 #End Region
@@ -57,8 +61,7 @@ Friend NotInheritable Class CCOMTool
 	End Property
 
     ''' <summary>
-    ''' The setter discards its value. The getter only returns _COMProgID, which nothing in this
-    ''' class assigns.
+    ''' The setter discards its value. The getter returns the ProgID given to the constructor.
     ''' </summary>
     Property ProgId() As String Implements IPlugin.ProgId
         Get
@@ -100,8 +103,14 @@ Friend NotInheritable Class CCOMTool
 
     End Sub
 
+    ''' <summary>
+    ''' Calls the object's own PluginRun by name, so it need not implement IPlugin; the context it
+    ''' hands back replaces Value.
+    ''' </summary>
     Public Sub PluginRun(ByRef Value As IPluginContext) Implements IPlugin.PluginRun
-
+        _COMMethodParms = New Object() {Value}
+        _COMType.InvokeMember("PluginRun", Reflection.BindingFlags.InvokeMethod, Nothing, _COMObject, _COMMethodParms)
+        Value = CType(_COMMethodParms(0), IPluginContext)
     End Sub
 
     Public Sub PluginConfigure() Implements IPlugin.PluginConfigure

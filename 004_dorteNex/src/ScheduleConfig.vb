@@ -50,6 +50,24 @@ Module ScheduleConfig
     End Function
 
     ''' <summary>
+    ''' There is no COM: makes the class of a loaded assembly whose ProgId attribute or full name
+    ''' is szProgID (in any case), and throws where none fits.
+    ''' </summary>
+    Public Function CreateObject(ByVal szProgID As String) As Object
+        For Each oAsm As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
+            If oAsm.IsDynamic Then Continue For
+            For Each oType As Type In oAsm.GetExportedTypes()
+                Dim oProgId = CType(Attribute.GetCustomAttribute(oType, GetType(Runtime.InteropServices.ProgIdAttribute)), Runtime.InteropServices.ProgIdAttribute)
+                If String.Equals(oType.FullName, szProgID, StringComparison.OrdinalIgnoreCase) OrElse _
+                    (oProgId IsNot Nothing AndAlso String.Equals(oProgId.Value, szProgID, StringComparison.OrdinalIgnoreCase)) Then
+                    Return Activator.CreateInstance(oType)
+                End If
+            Next
+        Next
+        Throw New TypeLoadException("No class for ProgID " & szProgID)
+    End Function
+
+    ''' <summary>
     ''' Name to ini: the .ini file name of a tool file or of a ProgID, so that "C:\Tools\a.b.ini"
     ''' and the ProgID "a.b" meet.
     ''' </summary>

@@ -51,7 +51,7 @@ Friend NotInheritable Class cPluginTool
     End Sub
 
     Public Sub PluginRun(ByRef Value As IPluginContext) Implements IPlugin.PluginRun
-
+        mTool.PluginRun(Value)
     End Sub
 
     Public Sub PluginRun() Implements IPlugin.PluginRun
@@ -78,19 +78,23 @@ Friend NotInheritable Class cPluginTool
     End Sub
 
     ''' <summary>
-    ''' szProgID is not stored. Set ProgId after construction to give the tool an id.
+    ''' Creates the IPlugin class that szProgID names.
     ''' </summary>
     Public Sub New(ByVal szProgID As String)
+        mProgId = szProgID
+        InitObject()
     End Sub
 
     Public Sub New(ByRef Value As IPluginContext)
     End Sub
 
     ''' <summary>
-    ''' Always reports False, while CCOMTool.InitObject always reports True.
+    ''' Throws where no class fits or the class is no IPlugin.
     ''' </summary>
     Private Function InitObject() As Boolean
-        Return False
+        mTool = CType(CreateObject(mProgId), IPlugin)
+        mToolType = mTool.GetType()
+        Return True
     End Function
 
 End Class

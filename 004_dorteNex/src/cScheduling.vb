@@ -31,6 +31,10 @@ Public NotInheritable Class cScheduling
     ''' and RefreshTools() runs UnloadTools before it reads the collection.
     ''' </summary>
     Public _Tools As Collection
+    ''' <summary>
+    ''' The tools that RunSchedule runs, one cTool per tool file beside its entry in _Tools.
+    ''' </summary>
+    Private m_RunTools As New List(Of cTool)
     Public m_ImageList As ImageList
 
     ''' <summary>
@@ -44,6 +48,9 @@ Public NotInheritable Class cScheduling
     Private Const MAX_PATH As Integer = 512
     Private m_szToolsDir As String
     Private m_szIconsDir As String
+	''' <summary>
+	''' What clsScheduler.Suspend reads and writes: True suspends the schedule.
+	''' </summary>
 	Public m_bEnabled As Boolean
     Private Shared m_Scheduling As cScheduling
 	Private _eLog As cLog
@@ -233,6 +240,8 @@ Public NotInheritable Class cScheduling
 			End With
 			' Duplicate ProgIDs are all added; FindTool returns the first match.
 			_Tools.Add(configureObject)
+			Dim oTool As New cTool
+			If oTool.LoadTool(szFile) Then m_RunTools.Add(oTool)
 		Next szFile
 
 		' need to setup a file watcher on the directory; UnloadTools disposed the last one
@@ -286,13 +295,20 @@ Public NotInheritable Class cScheduling
 		' because they are wrapped in the cDynamicControl logic, from
 		' this point down nothing will shutdown
 		_Tools = New Collection
+		m_RunTools = New List(Of cTool)
     End Sub
 
     ''' <summary>
-    ''' Reschedules the controller
+    ''' Reschedules the controller: runs each loaded tool that is due, once per due time, unless
+    ''' the schedule is suspended.
     ''' </summary>
     Public Sub RunSchedule()
-
+        Dim dtNow As Date = Now
+        If m_bEnabled Then Return
+        ' a copy, since a watched change may reload the tools meanwhile
+        For Each oTool As cTool In m_RunTools.ToArray()
+            If oTool.CheckRun(dtNow) Then oTool.Run(True)
+        Next
     End Sub
 
 #Region "File Functions"

@@ -14,7 +14,7 @@ Imports System.ServiceProcess
     Private svcController As ServiceController
 
     Public Sub New(ByVal pSvcName As String, ByVal pExeName As String, ByVal pAutoStart As Boolean)
-
+        svcController = New ServiceController(pSvcName)
     End Sub
 
     Public Function GetMessage() As String Implements gardeTix.IPlugin.GetMessage
@@ -42,8 +42,16 @@ Imports System.ServiceProcess
 
     End Sub
 
+    ''' <summary>
+    ''' Starts the service where it is not running and waits, up to 30 seconds, until it runs; the
+    ''' context's Result gets the service's status.
+    ''' </summary>
     Public Sub PluginRun(ByRef Value As gardeTix.IPluginContext) Implements gardeTix.IPlugin.PluginRun
-
+        If svcController.Status <> ServiceControllerStatus.Running Then
+            svcController.Start()
+            svcController.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(30))
+        End If
+        Value.Result = svcController.Status
     End Sub
 
     Public Sub PluginStart() Implements gardeTix.IPlugin.PluginStart
