@@ -1,5 +1,5 @@
 ''' <summary>
-''' Runs the example named by the first argument: colorbutton, valbevo, scheduler, albevex, tortebex.
+''' Runs the example named by the first argument: colorbutton, valbevo, scheduler, albevex, tortebex, gardetix.
 ''' </summary>
 Module Program
 
@@ -17,8 +17,10 @@ Module Program
                 AlbeVexExample.Run(args.Skip(1).ToArray)
             Case "tortebex"
                 TorteBexExample.Run()
+            Case "gardetix"
+                GardeTixExample.Run()
             Case Else
-                Console.WriteLine("usage: examples.exe colorbutton | valbevo COMMAND | scheduler [PORT] | albevex [URL FILE] | tortebex")
+                Console.WriteLine("usage: examples.exe colorbutton | valbevo COMMAND | scheduler [PORT] | albevex [URL FILE] | tortebex | gardetix")
         End Select
     End Sub
 

@@ -14,6 +14,7 @@ Friend Class Form05
     Private WithEvents m_tmrSchedule As New Timer With {.Interval = 1000}
     Private m_lvTools As New ListView With {.View = View.Details, .Dock = DockStyle.Fill, .FullRowSelect = True}
     Private m_Tray As New NotifyIcon With {.Text = "Scheduler"}
+    Private m_bToolsChanged As Boolean
 
     Public Sub New()
         Me.Text = "Scheduler"
@@ -55,13 +56,18 @@ Friend Class Form05
     End Sub
 
     ''' <summary>
-    ''' The list is filled again once the refresh that raised this is through.
+    ''' Raised as a refresh starts, on the watcher's thread: the timer fills the list again once
+    ''' the refresh is through.
     ''' </summary>
     Private Sub m_Scheduling_NotifyToolsChange() Handles m_Scheduling.NotifyToolsChange
-        If Me.IsHandleCreated Then Me.BeginInvoke(New MethodInvoker(AddressOf ListTools))
+        m_bToolsChanged = True
     End Sub
 
     Private Sub m_tmrSchedule_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_tmrSchedule.Tick
+        If m_bToolsChanged Then
+            m_bToolsChanged = False
+            ListTools()
+        End If
         m_Scheduling.RunSchedule()
     End Sub
 
