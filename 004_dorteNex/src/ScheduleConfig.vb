@@ -58,8 +58,14 @@ Module ScheduleConfig
     ''' </summary>
     Public Function CreateObject(ByVal szProgID As String) As Object
         For Each oAsm As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
-            If oAsm.IsDynamic Then Continue For
-            For Each oType As Type In oAsm.GetExportedTypes()
+            Dim aTypes() As Type
+            Try
+                aTypes = oAsm.GetExportedTypes()
+            Catch
+                ' dynamic, or a type of it needs an assembly that isn't here: it holds no tool
+                Continue For
+            End Try
+            For Each oType As Type In aTypes
                 Dim oProgId = CType(Attribute.GetCustomAttribute(oType, GetType(Runtime.InteropServices.ProgIdAttribute)), Runtime.InteropServices.ProgIdAttribute)
                 If String.Equals(oType.FullName, szProgID, StringComparison.OrdinalIgnoreCase) OrElse _
                     (oProgId IsNot Nothing AndAlso String.Equals(oProgId.Value, szProgID, StringComparison.OrdinalIgnoreCase)) Then
