@@ -5,7 +5,11 @@ Imports albeVex
 ''' (CTokens) and formats a URL (pelrobexDotNetLib). Given a URL and a file, it gets the URL with
 ''' cWinInet.GetURLAsFile, saves it to the file and prints the HTTP status (or WinInet error code)
 ''' and the file's size. Writes a registry value and reads it back (cRegistry), and reads a setting
-''' written to ELDEFEN.INI in a temporary Windows folder (cSettings).
+''' written to ELDEFEN.INI in a temporary Windows folder (cSettings). Starts the KRF stand-in
+''' (stubs/KrfServer) on 127.0.0.1, which the program folder's hosts file points the KRF host names
+''' at, loads the redundancy list it serves (cService), steps through its services, diagnoses the
+''' current one and asks for the contract, which the stand-in refuses; once the stand-in is stopped,
+''' diagnoses its service as down.
 ''' </summary>
 Module AlbeVexExample
 
@@ -37,6 +41,19 @@ Module AlbeVexExample
             Console.WriteLine("GET " & args(0) & ": status " & lStatus)
             If IO.File.Exists(args(1)) Then Console.WriteLine(args(1) & ": " & New IO.FileInfo(args(1)).Length & " bytes")
         End If
+
+        g_szProgDir = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath, "albevex_service")).FullName
+        Dim szServed As String = IO.Directory.CreateDirectory(IO.Path.Combine(g_szProgDir, "krf", "redundancy")).Parent.FullName
+        IO.File.WriteAllLines(IO.Path.Combine(szServed, "redundancy", "alaredun.ini"), {"[WinTOTAL]", "Service1=www.primary-host.example/svc/one", "Service2=www.secondary-host.example/svc/two"})
+        Dim oServer As New KrfServer(szServed)
+        IO.File.WriteAllText(IO.Path.Combine(g_szProgDir, "hosts"), oServer.Host & " www.primary-host.example www.secondary-host.example backup.primary-host.example" & vbLf)
+        IO.File.Delete(IO.Path.Combine(g_szProgDir, "alaredun.ini"))
+        Dim oService As New cService, nCondition As Integer
+        Console.WriteLine("redundancy list {0}: {1} (condition {2})", oService.RedundancyFilePath, oService.LoadRedunURLs("alaredun", nCondition), CType(nCondition, cService.RDREDUN))
+        Console.WriteLine("services: {0}, next {1}, next {2}; www.primary-host.example is {3}", oService.Service, oService.NextService, oService.NextService, oService.ResolveHostNameToIP("www.primary-host.example"))
+        Console.WriteLine("diagnose: {0}; contract: {1}", oService.diagnose, oService.VerifyContract(GetCustomerNumber))
+        oServer.Stop()
+        Console.WriteLine("stand-in stopped, diagnose: {0}", oService.diagnose)
     End Sub
 
 End Module

@@ -113,6 +113,13 @@ Private Const _REDUNBETA As String = "alaredunbeta"
 Private Const _REDUNINTERNAL As String = "alareduninternal"
 Private Const _REDUNKEEP As String = "alaredunkeep"
 
+''' <summary>
+''' A list older than this many days is stale and is downloaded anew.
+''' </summary>
+Private Const RF_STALEDAYS As Integer = 7
+' the key of EncryptPW and DecryptPW
+Private Const PW_KEY As String = "SRVC"
+
 
 Private m_inet As cWinInet
 Private m_bOffline As Boolean
@@ -157,10 +164,10 @@ Private _eLog As cLog
 '************************************************************************************************
 Public Property beta() As Boolean
     Get
-
+        Return FileNamePart(FNP.NAME, _RedunFullName).ToLower = _REDUNBETA
     End Get
     Set(ByVal Value As Boolean)
-
+        _RedunFullName = Path.Combine(m_szRedunPath, If(Value, _REDUNBETA, _REDUN) & ".ini")
     End Set
 End Property
 
@@ -171,7 +178,7 @@ End Property
 '************************************************************************************************
 Public ReadOnly Property LoadBalanced() As Boolean
     Get
-
+        Return m_bLoadBalance
     End Get
 End Property
 
@@ -182,7 +189,7 @@ End Property
 '************************************************************************************************
 Public ReadOnly Property DiagnosticCode() As Integer
     Get
-
+        Return m_lDiagCode
     End Get
 End Property
 
@@ -190,7 +197,17 @@ End Property
 ' description	: initialize a description of this service and setup our box insets
 '************************************************************************************************
 Public Sub InitializeService()
-
+    m_inet = New cWinInet
+    _ServiceURLs = New ArrayList
+    m_szProgDir = If(g_szProgDir <> "", g_szProgDir, AppDomain.CurrentDomain.BaseDirectory)
+    m_szRedunPath = m_szProgDir
+    ' WINTOTAL, MERCURY, VAULT or XSITE
+    _RedunSectionName = m_lApplication.ToString.Substring(3)
+    beta = g_bBeta
+    m_bConvertHostToIP = File.Exists(pelrobexHostsFilePath)
+    m_bDisablePing = IniReader.ReadBoolean(cSettings.EldefenINI, "Settings", "VBOffline", False)
+    ' the settings' password as stored, EncryptPW's form
+    m_szPassword = cSettings.GetcSettings.Password
 End Sub
 
 ''************************************************************************************************
@@ -200,7 +217,7 @@ End Sub
 ''*************************************************************************************************
 Public ReadOnly Property IniSection() As String
     Get
-
+        Return _RedunSectionName
     End Get
 End Property
 
@@ -212,10 +229,11 @@ End Property
 '************************************************************************************************
 Private Property ServiceIndex() As Integer
     Get
-
+        Return m_lIndex
     End Get
     Set(ByVal Value As Integer)
-
+        ' past either end of the list it wraps round
+        m_lIndex = If(_ServiceURLs.Count > 0, ((Value Mod _ServiceURLs.Count) + _ServiceURLs.Count) Mod _ServiceURLs.Count, 0)
     End Set
 End Property
 
@@ -225,7 +243,7 @@ End Property
 '************************************************************************************************
 Public ReadOnly Property ServicePingable() As Boolean
     Get
-
+        Return Service <> "" AndAlso PingHost(Service)
     End Get
 End Property
 
@@ -236,7 +254,7 @@ End Property
 '************************************************************************************************
 Public ReadOnly Property Service() As String
     Get
-
+        Return If(_ServiceURLs.Count > 0, CStr(_ServiceURLs(m_lIndex)), "")
     End Get
 End Property
 
@@ -247,23 +265,30 @@ End Property
 '************************************************************************************************
 Public ReadOnly Property NextService() As String
     Get
-
+        ServiceIndex = m_lIndex + 1
+        Return Service
     End Get
 End Property
 
+''' <summary>
+''' Steps on to the next service that answers a ping, the current one last; "" where none does.
+''' </summary>
 Public ReadOnly Property NextValidService() As String
     Get
-
+        For i As Integer = 1 To _ServiceURLs.Count
+            If PingHost(NextService) Then Return Service
+        Next
+        Return ""
     End Get
 End Property
 
 '************************************************************************************************
-' description	: get the current service url being used
+' description	: get the service url after the current one, staying on the current one
 '
 '************************************************************************************************
 Public ReadOnly Property NextURL() As String
     Get
-
+        Return If(_ServiceURLs.Count > 0, CStr(_ServiceURLs((m_lIndex + 1) Mod _ServiceURLs.Count)), "")
     End Get
 End Property
 
@@ -274,7 +299,14 @@ End Property
 '************************************************************************************************
 Public ReadOnly Property LoadBalancedService() As String
     Get
-
+        ' the list's services that answer a ping are balanced, one picked at random each time
+        If Not m_bBalancingAttempted Then
+            m_bBalancingAttempted = True
+            _ServicesBalancing = New ArrayList(_ServiceURLs.Cast(Of String).Where(AddressOf PingHost).ToArray)
+            m_bLoadBalance = _ServicesBalancing.Count > 0
+        End If
+        If m_bLoadBalance Then ServiceIndex = _ServiceURLs.IndexOf(_ServicesBalancing(New Random().Next(_ServicesBalancing.Count)))
+        Return Service
     End Get
 End Property
 
@@ -284,10 +316,10 @@ End Property
 '************************************************************************************************
 Public Property RedundancyFilePath() As String
     Get
-
+        Return _RedunFullName
     End Get
     Set(ByVal Value As String)
-
+        _RedunFullName = Value
     End Set
 End Property
 
@@ -298,21 +330,23 @@ End Property
 '************************************************************************************************
 Public Property HostNameToIP() As Boolean
     Get
-
+        Return m_bConvertHostToIP
     End Get
     Set(ByVal Value As Boolean)
-
+        m_bConvertHostToIP = Value
     End Set
 End Property
 
 '************************************************************************************************
-' description	: get/set our local hosts file path
+' description	: get our local hosts file path: "hosts" in the program folder. Its lines are
+'                 "address name ..." as in the system's hosts file, but the address may carry a
+'                 port (an IP end point such as 127.0.0.1:8080); # starts a comment.
 '
 ' return		: hosts file path
 '************************************************************************************************
 Private ReadOnly Property pelrobexHostsFilePath() As String
     Get
-
+        Return Path.Combine(m_szProgDir, "hosts")
     End Get
 End Property
 
@@ -322,19 +356,20 @@ End Property
 ' return		: nothing,
 '************************************************************************************************
 Public Sub ResetService()
-
+    m_lIndex = 0
+    m_bBalancingAttempted = False
 End Sub
 
 '************************************************************************************************
 ' description	: load registry entry with our link redunancy information based on vartye.
 '                 if a load balancing list does not exist. it trys to load for:  KRF_URL_1,KRF_URL_2
 '
-' parameters: reg section name
+' parameters: the list's name (alaredun, alaredunbeta, alareduninternal); "" keeps the list in use
 '
-' return		: success, RD_NOLOADBALANCING etc.
+' return		: RD_SUCCESS, or RD_SERVICESNONE where the list names no service
 '************************************************************************************************
 Public Function LoadRedunURLs(ByVal pRedunName As String) As RDREDUN
-
+    Return LoadRedunURLs(pRedunName, True, 0)
 End Function
 
 
@@ -344,15 +379,21 @@ End Function
 ''' condition ByRef.
 ''' </summary>
 Public Function LoadRedunURLs(ByVal pRedunName As String, ByVal verify As Boolean) As RDREDUN
-
+    Return LoadRedunURLs(pRedunName, verify, 0)
 End Function
 
 Public Function LoadRedunURLs(ByVal pRedunName As String, ByRef condition As Integer) As RDREDUN
-
+    Return LoadRedunURLs(pRedunName, True, condition)
 End Function
 
+''' <summary>
+''' With verify, a missing or stale list is downloaded first, and condition comes back as
+''' VerifyRedunFile's answer; without it the list is read as it is.
+''' </summary>
 Public Function LoadRedunURLs(ByVal pRedunName As String, ByVal verify As Boolean, ByRef condition As Integer) As RDREDUN
-
+    If pRedunName <> "" Then _RedunFullName = Path.Combine(m_szRedunPath, pRedunName & ".ini")
+    condition = If(verify, VerifyRedunFile(), RDREDUN.RD_SERVICESCURRENT)
+    Return ServiceUrls()
 End Function
 
 
@@ -367,14 +408,25 @@ End Function
 '                in the current program directory,. if not
 '                we will try to download this.
 '
-' return		: success, RD_NOLOADBALANCING etc.
+' return		: RD_SERVICESCURRENT, RD_SERVICESSTALE where a stale list could not be
+'                 downloaded anew, RD_SERVICESFILEMISSING where a missing one could not be
 '************************************************************************************************
 Private Function VerifyRedunFile() As RDREDUN
-
+    Dim bHad As Boolean = File.Exists(_RedunFullName)
+    If UpdateRedundancyFile() Then Return RDREDUN.RD_SERVICESCURRENT
+    Return If(bHad, RDREDUN.RD_SERVICESSTALE, RDREDUN.RD_SERVICESFILEMISSING)
 End Function
 
+' the list's services, the values of the application's section, in file order
 Private Function ServiceUrls() As RDREDUN
-
+    Dim aszEntries() As String = IniReader.ReadAllINIEntries(_RedunFullName, IniSection)
+    _ServiceURLs = New ArrayList
+    If aszEntries Is Nothing Then Return RDREDUN.RD_SERVICESFILEMISSING
+    For Each szEntry As String In aszEntries
+        _ServiceURLs.Add(szEntry.Substring(szEntry.IndexOf("="c) + 1).Trim)
+    Next
+    ResetService()
+    Return If(_ServiceURLs.Count > 0, RDREDUN.RD_SUCCESS, RDREDUN.RD_SERVICESNONE)
 End Function
 
 '************************************************************************************************
@@ -391,49 +443,76 @@ End Function
 '             m_bRegService must be True to access RegKeys Registry
 '************************************************************************************************
 Public Function ServiceAccessible(Optional ByVal pszServiceURL As String = "", Optional ByRef pbPing As Boolean = True, Optional ByRef pnReason As RDREDUN = RDREDUN.RD_SUCCESS) As Boolean
-
-
+    pnReason = RDREDUN.RD_SUCCESS
+    If pszServiceURL <> "" Then
+        ' a new server URL goes to the head of the list and becomes the current one
+        If Not _ServiceURLs.Contains(pszServiceURL) Then _ServiceURLs.Insert(0, pszServiceURL)
+        ServiceIndex = _ServiceURLs.IndexOf(pszServiceURL)
+    End If
+    If _ServiceURLs.Count = 0 Then
+        pnReason = RDREDUN.RD_SERVICESNONE
+        Return False
+    End If
+    If Not pbPing OrElse ServicePingable OrElse NextValidService <> "" Then Return True
+    pnReason = RDREDUN.RD_SERVICESPINGFAILED
+    Return False
 End Function
 
 '************************************************************************************************
 ' description	: validate our contained redundancy information
 '
 ' parameters	: szFileName - user may optionally choose an alternate redunancy file
-' return		: success or error code RD_SERVICESBLANK etc.
+' return		: RD_SUCCESS where the application's section names a service, RD_SERVICESNONE
+'                 where it names none, RD_SERVICESFILEMISSING where there is no such file
 '************************************************************************************************
 Public Function ValidateRedundancyFile(Optional ByRef szFileName As String = "") As RDREDUN
-
+    If szFileName = "" Then szFileName = _RedunFullName
+    Dim aszEntries() As String = IniReader.ReadAllINIEntries(szFileName, IniSection)
+    If aszEntries Is Nothing Then Return RDREDUN.RD_SERVICESFILEMISSING
+    Return If(aszEntries.Length > 0, RDREDUN.RD_SUCCESS, RDREDUN.RD_SERVICESNONE)
 End Function
 '************************************************************************************************
 ' description	: constructor.
 '************************************************************************************************
 Public Sub New(ByVal lApplication As DEFAULTAPPLICATION)
-
+    m_lApplication = lApplication
+    InitializeService()
 End Sub
 
 ''' <summary>
 ''' Without the DEFAULTAPPLICATION argument, m_lApplication keeps 0, which is DA_WINTOTAL.
 ''' </summary>
 Public Sub New()
-
+    InitializeService()
 End Sub
 
 
 '************************************************************************************************
 ' description	: get our redundancy list, and pass back in ServiceURLs
 '
-' return		: success, RD_NOLOADBALANCING etc.
+' return		: RD_SUCCESS, or RD_SERVICESNONE where there is none
 '************************************************************************************************
 Public Function GetBackupURLs(ByRef ServiceURLs As ArrayList) As RDREDUN
-
+    If _ServiceURLs.Count = 0 Then LoadRedunURLs("")
+    ServiceURLs = New ArrayList(_ServiceURLs)
+    Return If(ServiceURLs.Count > 0, RDREDUN.RD_SUCCESS, RDREDUN.RD_SERVICESNONE)
 End Function
 
 
 '************************************************************************************************
 'Name		:match_proj2000_mail
+' returns	: 1 where address (an e-mail address or a server's) is on the new proj2000 mail
+'             server, 2 where it is on the old one, else 0; where it matches, suggest comes back
+'             as the new server's name
 Public Function match_proj2000_mail(ByVal address As String, Optional ByRef suggest As String = "") As Integer
-
-
+    Dim szHost As String = ""
+    SplitURL(address.Substring(address.IndexOf("@"c) + 1), szHost)
+    Select Case szHost.ToLower
+        Case KNEWPROJ2000SERVER : match_proj2000_mail = 1
+        Case KOLDPROJ2000SERVER : match_proj2000_mail = 2
+        Case Else : Return 0
+    End Select
+    suggest = KNEWPROJ2000SERVER
 End Function
 
 '************************************************************************************************
@@ -444,7 +523,8 @@ End Function
 ' return		: boolean
 '************************************************************************************************
 Public Function IsOnline(ByVal bTryPing As Boolean)
-
+    m_bOffline = Not m_inet.IsOnline(bTryPing AndAlso Not m_bDisablePing)
+    Return Not m_bOffline
 End Function
 
 
@@ -464,11 +544,26 @@ End Function
 '  7	        = ER_LOADBALANCINGFAIL | ER_LOADBALNCINGREPLACE:" All services are currently down."
 '  8	        = ER_LOADBALANCINGSUCCESS: "Redundancy services are up, but
 ' parameters	: none
-' return success or failure
+' return RD_OK, or the RDDIAGNOSE code of the reason the current service does not answer
 '************************************************************************************************
 Public Function diagnose() As RDDIAGNOSE
-
-
+    Dim szHost As String = "", szIP As String = "", szBuffer As String = ""
+    If _ServiceURLs.Count = 0 Then LoadRedunURLs("")
+    SplitURL(IPURL(Service), szHost)
+    If Not IsOnline(False) Then
+        m_lDiagCode = RDDIAGNOSE.RD_NETWORKDOWN
+    ElseIf szHost = "" OrElse m_inet.GetHostByName(szHost, szIP) <> cWinInet.WSA.WSANOERROR Then
+        m_lDiagCode = If(m_inet.IsDNSDown, RDDIAGNOSE.RD_DNSUNREACHABLE, RDDIAGNOSE.RD_HOSTNOTFOUND)
+    ElseIf Not ServicePingable Then
+        ' where no server of the list answers a ping, all may be down
+        m_lDiagCode = If(_ServiceURLs.Cast(Of String).Any(AddressOf PingHost), RDDIAGNOSE.RD_SERVERUNREACHABLE, RDDIAGNOSE.RD_POSSIBLESERVERSDOWN)
+    ElseIf m_inet.getURLAsBuffer(IPURL(Service), szBuffer) >= 500 Then
+        ' the server answers a ping, but its service no request (a WinInet error code is 12000 up)
+        m_lDiagCode = RDDIAGNOSE.RD_POSSIBLESERVICESDOWN
+    Else
+        m_lDiagCode = RDDIAGNOSE.RD_OK
+    End If
+    Return m_lDiagCode
 End Function
 
 ''' <summary>
@@ -476,11 +571,26 @@ End Function
 ''' for format here.
 ''' </summary>
 Public Sub SaveIPEndPoint(ByVal host As String, ByVal ip As String)
-
+    Dim lines As New List(Of String)(If(File.Exists(pelrobexHostsFilePath), File.ReadAllLines(pelrobexHostsFilePath), New String() {}))
+    ' the host's earlier line gives way to the new one
+    lines.RemoveAll(Function(szLine) HostsEntry(szLine).Skip(1).Contains(host, StringComparer.OrdinalIgnoreCase))
+    lines.Add(ip & vbTab & host)
+    File.WriteAllLines(pelrobexHostsFilePath, lines)
 End Sub
 
+' the address of szHostName in the hosts file, or ""
 Public Function lookupIPHostFile(ByVal szHostName As String) As String
+    If Not File.Exists(pelrobexHostsFilePath) Then Return ""
+    For Each szLine As String In File.ReadAllLines(pelrobexHostsFilePath)
+        Dim aszEntry() As String = HostsEntry(szLine)
+        If aszEntry.Skip(1).Contains(szHostName, StringComparer.OrdinalIgnoreCase) Then Return aszEntry(0)
+    Next
+    Return ""
+End Function
 
+' a hosts file line's address and names, its comment left out
+Private Shared Function HostsEntry(ByVal szLine As String) As String()
+    Return szLine.Split("#"c)(0).Split(New Char() {" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
 End Function
 
 ''' <summary>
@@ -488,7 +598,30 @@ End Function
 ''' passed, not a literal or an omitted argument.
 ''' </summary>
 Public Function ResolveHostNameToIP(ByVal pszHost As String, Optional ByRef pbUseCache As Boolean = True) As String
+    ' while HostNameToIP is off, names are left to the system
+    If Not m_bConvertHostToIP OrElse IsIp(pszHost) Then Return pszHost
+    Dim szIP As String = If(pbUseCache, lookupIPHostFile(pszHost), "")
+    ' pbUseCache comes back True where the hosts file answered; a name resolved otherwise is saved there
+    pbUseCache = szIP <> ""
+    If szIP = "" AndAlso m_inet.GetHostByName(pszHost, szIP) = cWinInet.WSA.WSANOERROR Then SaveIPEndPoint(pszHost, szIP)
+    Return szIP
+End Function
 
+' szURL with its host resolved by ResolveHostNameToIP
+Private Function IPURL(ByVal szURL As String) As String
+    Dim szHost As String = ""
+    SplitURL(szURL, szHost)
+    If szHost = "" Then Return szURL
+    Dim szIP As String = ResolveHostNameToIP(szHost)
+    If szIP = "" Then Return szURL
+    Return szURL.Substring(0, szURL.IndexOf(szHost)) & szIP & szURL.Substring(szURL.IndexOf(szHost) + szHost.Length)
+End Function
+
+' true where szURL's server answers a ping, or pinging is disabled (VBOffline)
+Private Function PingHost(ByVal szURL As String) As Boolean
+    Dim szHost As String = ""
+    SplitURL(IPURL(szURL), szHost)
+    Return m_bDisablePing OrElse m_inet.Ping(szHost)
 End Function
 
 '************************************************************************************************
@@ -499,7 +632,24 @@ End Function
 '                 cpp program path to our owned code or passed files.
 '************************************************************************************************
 Public Function UpdateRedundancyFile() As Boolean
-
+    Dim szNew As String = _RedunFullName & ".new"
+    Dim aszURLs() As String
+    If File.Exists(_RedunFullName) AndAlso File.GetLastWriteTime(_RedunFullName) > Now.AddDays(-RF_STALEDAYS) Then Return True
+    Select Case FileNamePart(FNP.NAME, _RedunFullName).ToLower
+        Case _REDUNBETA : aszURLs = {KRFB_URL_1, KRFB_URL_2, KRFB_URL_3}
+        Case _REDUNINTERNAL : aszURLs = {KRFI_URL_1, KRFI_URL_2}
+        Case Else : aszURLs = {KRF_URL_1, KRF_URL_2, KRF_URL_3}
+    End Select
+    ' each location in turn, until one serves a list that names this application's services
+    For Each szURL As String In aszURLs
+        If m_inet.GetURLAsFile(IPURL(szURL), szNew) = 200 AndAlso ValidateRedundancyFile(szNew) = RDREDUN.RD_SUCCESS Then
+            File.Copy(szNew, _RedunFullName, True)
+            File.Delete(szNew)
+            Return True
+        End If
+    Next
+    File.Delete(szNew)
+    Return False
 End Function
 
 
@@ -509,14 +659,31 @@ End Function
 ''' CT_CONTRACTVALID (0), which is a check result, not a contract type.
 ''' </summary>
 Public Function VerifyContract(ByVal pszCustomerNumber As String, Optional ByRef peContractType As CONTRACTS = CONTRACTS.CT_CONTRACTVALID, Optional ByRef pdtExpirationDate As Date = #12:00:00 AM#, Optional ByRef is_beta As Boolean = False, Optional ByRef pbPromptIfExpiring As Boolean = False) As CONTRACTS
+    Dim szReply As String = ""
+    Dim aszTokens() As String = Nothing
+    Dim nResult As Integer
+    g_bContractVerified = False
+    If _ServiceURLs.Count = 0 Then LoadRedunURLs("")
+    ' the list's contract service answers the token list "result,contract type,expiration date,beta"
+    If Service = "" OrElse m_inet.PostUrlAsBuffer(IPURL(Service), "customer=" & UrlEncode(pszCustomerNumber) & "&password=" & UrlEncode(DecryptPW(m_szPassword)), szReply) <> 200 _
+        OrElse CTokens.FillArrayWithTokens(aszTokens, szReply.Trim) = 0 OrElse Not Integer.TryParse(aszTokens(1), nResult) Then Return CONTRACTS.CT_CONTRACTERROR
+    ' a refusal gives its reason: expired, missing or error
+    If nResult <> CONTRACTS.CT_CONTRACTVALID Then Return If(nResult < 0 AndAlso nResult >= CONTRACTS.CT_CONTRACTERROR, nResult, CONTRACTS.CT_CONTRACTERROR)
+    If aszTokens.Length < 5 OrElse Not Date.TryParse(aszTokens(3), Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, pdtExpirationDate) Then Return CONTRACTS.CT_CONTRACTERROR
+    If pdtExpirationDate < Today Then Return CONTRACTS.CT_CONTRACTEXPIRED
+    peContractType = CInt(Val(aszTokens(2)))
+    is_beta = aszTokens(4) = "1"
+    g_bContractVerified = True
+    Return CONTRACTS.CT_CONTRACTVALID
 End Function
 
+' a stored password: EnCryptAscii's pairs, URL-encoded, since they hold control and non-ASCII characters
 Private Function DecryptPW(ByRef pw As String) As String
-
+    Return DecryptAscii(UrlDecode(pw), PW_KEY)
 End Function
 
 Private Function EncryptPW(ByRef pw As String) As String
-
+    Return UrlEncode(EnCryptAscii(pw, PW_KEY))
 End Function
 
 End Class
