@@ -770,6 +770,13 @@ Public Class cLog
     '*    When true, it forces all status logs to the activity file
     Private _lLogIndex As Integer
     '*    Keeps track of the number of log attempts made so far.
+    Private _SMTPServer As String
+    Private _SMTPPort As Integer
+    Private _MailTo As String
+    Private _MailFrom As String
+    '*    The mail server, its port and the addresses SMTPSendLogs uses, read by Init.
+    Private Shared ReadOnly _LogFiles() As String = {"error.log", "status.log", "activity.log"}
+    '*    The file of each E_LOG_TYPE in LogDir, in the enum's order.
     Public Property ProgramDir() As String
         Set(ByVal value As String)
             _ProgDir = value
@@ -821,8 +828,24 @@ Public Class cLog
         Call Init(PRODUCTID, 100, szINI, szSec)
 
     End Sub
+    ''' <summary>
+    ''' Reads the section szSec of szINI: LogDir (the log folder, by default Logs in the program's
+    ''' folder), Verbose (status records go to the activity file), SMTPServer, SMTPPort (25), MailTo
+    ''' and MailFrom (MailTo). Mercury's customer number comes from its config file in ProgramDir.
+    ''' </summary>
     Public Sub Init(ByVal PRODUCTID As PRODUCT, ByVal lModuleCode As Integer, ByVal szINI As String, ByVal szSec As String)
+        _ModuleCode = lModuleCode
+        _IniFileName = szINI
+        _szComputerName = Environment.MachineName
+        If String.IsNullOrEmpty(_UserName) Then _UserName = Environment.UserDomainName & "." & Environment.UserName
+        If PRODUCTID = PRODUCT.MERCURY AndAlso Not String.IsNullOrEmpty(_ProgDir) Then _CustomerNumber = GetMercuryCustomerNumber(_ProgDir)
 
+        _VerboseMode = IniReader.ReadBoolean(szINI, szSec, "Verbose", False)
+        _SMTPServer = IniReader.ReadString(szINI, szSec, "SMTPServer", "")
+        _SMTPPort = IniReader.ReadInteger(szINI, szSec, "SMTPPort", 25)
+        _MailTo = IniReader.ReadString(szINI, szSec, "MailTo", "")
+        _MailFrom = IniReader.ReadString(szINI, szSec, "MailFrom", _MailTo)
+        LogDir = IniReader.ReadString(szINI, szSec, "LogDir", Application.StartupPath & "\Logs")
     End Sub
 
 
@@ -842,11 +865,15 @@ Public Class cLog
     End Function
     Public Function elog(ByVal function_code As Integer, ByVal status_type As E_STATUS_TYPE, ByVal Status As Integer, ByVal status_context As E_STATUS_CONTEXT, ByVal code_context As Integer, ByVal errstring As String) As Boolean
 
+        Return debug_log(E_LOG_TYPE.LT_ERROR, function_code, status_type, Status, status_context, code_context, errstring)
+
     End Function
 #End Region
 
 #Region "slog"
     Public Function slog(ByRef function_code As Integer, ByRef status_type As E_STATUS_TYPE, ByRef Status As Integer, Optional ByRef status_context As E_STATUS_CONTEXT = E_STATUS_CONTEXT.SC_GENERAL, Optional ByRef code_context As Integer = -1) As Boolean
+
+        Return debug_log(E_LOG_TYPE.LT_STATUS, function_code, status_type, Status, status_context, code_context)
 
     End Function
 #End Region
@@ -854,15 +881,21 @@ Public Class cLog
 #Region "dbelog"
     Public Function dbelog(ByRef function_code As Integer, ByRef status_type As E_STATUS_TYPE, ByRef Status As Integer, Optional ByRef code_context As Integer = -1) As Boolean
 
+        Return elog(function_code, status_type, Status, E_STATUS_CONTEXT.SC_DATABASE, code_context)
+
     End Function
 #End Region
 
 #Region "dbslog"
     Public Function dbslog(ByRef function_code As Integer, ByRef status_type As E_STATUS_TYPE, ByRef Status As Integer, Optional ByRef code_context As Integer = -1) As Boolean
 
+        Return slog(function_code, status_type, Status, E_STATUS_CONTEXT.SC_DATABASE, code_context)
+
     End Function
 
     Public Function log(ByVal log_type As E_LOG_TYPE, ByVal function_code As Integer, ByVal status_type As E_STATUS_TYPE, ByVal Status As Integer, Optional ByVal status_context As E_STATUS_CONTEXT = E_STATUS_CONTEXT.SC_GENERAL, Optional ByVal code_context As Integer = -1) As Boolean
+
+        Return debug_log(log_type, function_code, status_type, Status, status_context, code_context)
 
     End Function
 #End Region
@@ -870,11 +903,23 @@ Public Class cLog
 #Region "alog"
     Public Function alog(ByVal function_code As Integer, ByVal Status As Integer, Optional ByVal code_context As Integer = -1) As Boolean
 
+        Return debug_log(E_LOG_TYPE.LT_ACTIVITY, function_code, E_STATUS_TYPE.ST_USER, Status, E_STATUS_CONTEXT.SC_GENERAL, code_context)
+
     End Function
 
+    ''' <summary>
+    ''' Appends the record as one line to the file of its log type in LogDir. False when it can't.
+    ''' </summary>
     Private Function WriteLogRecord(ByRef record As String) As Boolean
 
-        Return True
+        _lLogIndex += 1
+        If Not VerifyLogDir() Then Return False
+        Try
+            File.AppendAllText(_LogDir & _LogFiles(CInt(ReadRecord(record)(1))), record & vbCrLf)
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
 
     End Function
 
@@ -883,19 +928,38 @@ Public Class cLog
 #Region "build_record"
     Private Function build_record(ByRef lt As Integer, ByRef fc As Integer, ByRef c As Integer, ByRef sc As Integer, ByRef st As Integer, ByRef s As Integer, Optional ByRef error_string As String = "") As String
 
+        ' time, log type, module, function code, code context, status context, status type, status,
+        ' error text; tabs and line breaks in the text become spaces to keep the record one line
+        Dim szError As String = If(error_string, "").Replace(vbTab, " ").Replace(vbCr, " ").Replace(vbLf, " ")
+        Return String.Join(vbTab, Now.ToString("yyyy-MM-dd HH:mm:ss"), lt, _ModuleCode, fc, c, sc, st, s, szError)
+
     End Function
 #End Region
 
 #Region "ReadRecord"
+    ''' <summary>
+    ''' The fields of a build_record line, in its order; the error text is the last.
+    ''' </summary>
     Private Function ReadRecord(ByRef record As String) As String()
+
+        Return record.Split(New Char() {CChar(vbTab)}, 9)
 
     End Function
 #End Region
 
 #Region "VerifyLogDir"
+    ''' <summary>
+    ''' Makes the log folder where it is missing. False when there is none and it can't be made.
+    ''' </summary>
     Private Function VerifyLogDir() As Boolean
 
-        Return False
+        If String.IsNullOrEmpty(_LogDir) Then Return False
+        Try
+            Directory.CreateDirectory(_LogDir)
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
 
     End Function
 #End Region
@@ -907,14 +971,31 @@ Public Class cLog
 #End Region
 
 #Region "GetMercuryCustomerNumber"
+    ''' <summary>
+    ''' The customer number of the ConfigData record in szProgDir's config.dat; "" when there is none.
+    ''' </summary>
     Private Function GetMercuryCustomerNumber(ByRef szProgDir As String) As String
 
+        Dim szFile As String = szProgDir & If(szProgDir.EndsWith("\"), "", "\") & "config.dat"
+        Dim nSize As Integer = Marshal.SizeOf(GetType(ConfigData))
+        If Not File.Exists(szFile) OrElse New FileInfo(szFile).Length < nSize Then Return ""
+        Dim hData As GCHandle = GCHandle.Alloc(File.ReadAllBytes(szFile), GCHandleType.Pinned)
+        Try
+            Return CType(Marshal.PtrToStructure(hData.AddrOfPinnedObject, GetType(ConfigData)), ConfigData).sCustNumber.Trim
+        Finally
+            hData.Free()
+        End Try
 
     End Function
 #End Region
 
 #Region "debug_log"
     Private Function debug_log(ByVal log_type As E_LOG_TYPE, ByVal function_code As Integer, ByVal status_type As E_STATUS_TYPE, ByVal Status As Integer, Optional ByVal status_context As E_STATUS_CONTEXT = E_STATUS_CONTEXT.SC_GENERAL, Optional ByVal code_context As Integer = -1, Optional ByRef errstring As String = "") As Boolean
+
+        ' verbose or debug mode forces status records to the activity file; -1 takes CodeContext
+        If log_type = E_LOG_TYPE.LT_STATUS AndAlso (_bdebug OrElse _VerboseMode) Then log_type = E_LOG_TYPE.LT_ACTIVITY
+        If code_context = -1 Then code_context = _CodeContext
+        Return WriteLogRecord(build_record(log_type, function_code, code_context, status_context, status_type, Status, errstring))
 
     End Function
 #End Region
@@ -927,16 +1008,48 @@ Public Class cLog
 
     End Function
 
+    ''' <summary>
+    ''' Mails the log files of LogDir to MailTo through SMTPServer: method 0 attaches them, any other
+    ''' method puts their text in the message. False when there are none or the mail fails.
+    ''' </summary>
     Public Function SMTPSendLogs(ByVal method As Integer) As Boolean
+
+        Dim szBody As String = ""
+        If String.IsNullOrEmpty(_SMTPServer) OrElse Not CreateLogBuffer(szBody) Then Return False
+        Using oMail As New Net.Mail.MailMessage(_MailFrom, _MailTo)
+            oMail.Subject = "Logs of " & _szComputerName & " " & _UserName & " " & _CustomerNumber
+            If method = 0 Then
+                oMail.Body = "Log files of " & _LogDir
+                For Each szFile As String In _LogFiles
+                    ' each part is named by its file in a Content-ID too
+                    If File.Exists(_LogDir & szFile) Then oMail.Attachments.Add(New Net.Mail.Attachment(_LogDir & szFile) With {.ContentId = szFile})
+                Next
+            Else
+                oMail.Body = szBody
+            End If
+            Try
+                Call New Net.Mail.SmtpClient(_SMTPServer, _SMTPPort).Send(oMail)
+                Return True
+            Catch ex As Exception
+                Return False
+            End Try
+        End Using
 
     End Function
 
 #End Region
 
 #Region "CreateLogBuffer"
+    ''' <summary>
+    ''' Fills data with the text of each log file in LogDir under its name. False when there is none.
+    ''' </summary>
     Private Function CreateLogBuffer(ByRef data As String) As Boolean
 
-        Return False
+        data = ""
+        For Each szFile As String In _LogFiles
+            If File.Exists(_LogDir & szFile) Then data &= "[" & szFile & "]" & vbCrLf & File.ReadAllText(_LogDir & szFile)
+        Next
+        Return data.Length > 0
 
     End Function
 #End Region
