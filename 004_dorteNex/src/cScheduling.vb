@@ -224,6 +224,11 @@ Public NotInheritable Class cScheduling
 			Return False
 		End If
 
+		' need to setup a file watcher on the directory; UnloadTools disposed the last one. It
+		' watches before the files are read, so a change made while they are read is not lost.
+		m_ToolWatch = New FileSystemWatcher(m_szToolsDir, "*.ini")
+		m_ToolWatch.EnableRaisingEvents = True
+
 		' Only top-level *.ini files are read. GetFiles does not guarantee an order, so the
 		' indexes FindTool returns can change between refreshes.
 		szFiles = Directory.GetFiles(m_szToolsDir, "*.ini")
@@ -244,9 +249,6 @@ Public NotInheritable Class cScheduling
 			If oTool.LoadTool(szFile) Then m_RunTools.Add(oTool)
 		Next szFile
 
-		' need to setup a file watcher on the directory; UnloadTools disposed the last one
-		m_ToolWatch = New FileSystemWatcher(m_szToolsDir, "*.ini")
-		m_ToolWatch.EnableRaisingEvents = True
 		Return True
     End Function
 
@@ -359,8 +361,11 @@ Public NotInheritable Class cScheduling
 	Private Sub m_ToolWatch_Changed(ByVal sender As Object, ByVal e As System.IO.FileSystemEventArgs) Handles m_ToolWatch.Changed
 		' Load the affected tool
 		ErrHandler.Log("Watch file changed, refresh tools now")
-		' Changed can fire several times for one save, and each time causes a full reload.
-		RefreshTools(e.FullPath)
+		' Changed can fire several times for one save, and each time causes a full reload, one
+		' after the other.
+		SyncLock Me
+			RefreshTools(e.FullPath)
+		End SyncLock
 	End Sub
 
 	''' <summary>
