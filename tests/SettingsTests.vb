@@ -13,6 +13,7 @@ Public Class SettingsTests
 
     Public Sub New()
         Environment.SetEnvironmentVariable("windir", m_szDir)
+        cSettings.GetcSettings.DisposecSettings()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
