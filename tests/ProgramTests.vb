@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports dorteNex
 
 ''' <summary>
@@ -9,7 +8,7 @@ Public Class ProgramTests
 
     Private Shared ReadOnly m_szApp As String = Path.GetDirectoryName(GetType(cScheduling).Assembly.Location)
 
-    Private Shared Function WaitFor(ByVal fnDone As Func(Of Boolean), Optional ByVal nMs As Integer = 15000) As Boolean
+    Friend Shared Function WaitFor(ByVal fnDone As Func(Of Boolean), Optional ByVal nMs As Integer = 15000) As Boolean
         Dim dtEnd As Date = Now.AddMilliseconds(nMs)
         Do Until fnDone() OrElse Now > dtEnd
             Application.DoEvents()
@@ -124,8 +123,7 @@ Public Class ProgramTests
         Dim szKey As String = oPopup.ShowMessage("Scheduler", "Run the tool", szMarker & ".sh", "")
         Assert.True(oPopup.FormExists(szKey))
         Dim frm As Form = Application.OpenForms.OfType(Of valbeVo.TaskBarNotifier).Last
-        Dim lbl As Label = frm.Controls.OfType(Of Label).First(Function(l) l.Text = "Run the tool")
-        frm.Invoke(Sub() GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(lbl, New Object() {EventArgs.Empty}))
+        frm.Invoke(Sub() TrayMessagesTests.ClickLabel(frm, "Run the tool"))
         Assert.True(WaitFor(Function() File.Exists(szMarker) AndAlso Not oPopup.FormExists(szKey)))
 
         Dim fnOpen As Func(Of String, Form) = Function(szTitle) Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Text = szTitle AndAlso f.Visible)

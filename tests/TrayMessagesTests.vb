@@ -10,17 +10,9 @@ Public Class TrayMessagesTests
         Return Application.OpenForms.OfType(Of valbeVo.TaskBarNotifier)().LastOrDefault(Function(f) f.Visible)
     End Function
 
-    Private Shared Sub ClickLabel(ByVal frm As Form, ByVal szText As String)
+    Friend Shared Sub ClickLabel(ByVal frm As Form, ByVal szText As String)
         Dim lbl As Label = frm.Controls.OfType(Of Label)().First(Function(l) l.Text = szText)
         GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(lbl, New Object() {EventArgs.Empty})
-    End Sub
-
-    Private Shared Sub Pump(ByVal nMs As Integer)
-        Dim dtEnd As Date = Now.AddMilliseconds(nMs)
-        Do While Now < dtEnd
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
     End Sub
 
     <Fact>
@@ -38,8 +30,7 @@ Public Class TrayMessagesTests
         Assert.True(oTray.FormExists("k1"))
 
         ClickLabel(frm, "Action text")
-        Pump(1000)
-        Assert.True(File.Exists(szMarker))
+        Assert.True(ProgramTests.WaitFor(Function() File.Exists(szMarker), 1000))
         Assert.False(oTray.FormExists("k1"))
     End Sub
 
@@ -52,8 +43,7 @@ Public Class TrayMessagesTests
         ClickLabel(FindNotifier(), "Nothing to run")
         Assert.True(oTray.FormExists("k2"))
 
-        Pump(4500)
-        Assert.False(oTray.FormExists("k2"))
+        Assert.True(ProgramTests.WaitFor(Function() Not oTray.FormExists("k2"), 4500))
     End Sub
 
 End Class
