@@ -129,6 +129,17 @@ Public Class AlbeVexTests
     End Sub
 
     <Fact>
+    Public Sub EncryptedTextDecryptsWithItsKey()
+        For Each szKey As String In {"K3y!", "SRVC"}
+            For Each szPlain As String In {"Hello, World 123!", "pass word~", "abc"}
+                Assert.Equal(szPlain, DecryptAscii(EnCryptAscii(szPlain, szKey), szKey))
+            Next
+        Next
+        Assert.Equal("", EnCryptAscii("abc", "wxy"))
+        Assert.Equal("", DecryptAscii(EnCryptAscii("abc", "wxyz"), "wxyzz"))
+    End Sub
+
+    <Fact>
     Public Sub FormatUrlAndFileNamePartKinds()
         Dim szUrl As String = "www.Example.com:81/Dir/Page.htm"
         Assert.Equal({"http://www.Example.com:81/dir/page.htm", "Example.com", "www.Example.com", "com", "Example", "ftp://www.Example.com/dir/page.htm", "https://www.Example.com/dir/page.htm"},

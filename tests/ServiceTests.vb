@@ -40,6 +40,12 @@ Public Class ServiceTests
         Assert.True(oService.ServiceAccessible())
         Assert.Equal(CONTRACTS.CT_CONTRACTMISSING, oService.VerifyContract("C-1042"))
         Assert.False(g_bContractVerified)
+        ' as it is with a password stored in the settings in EncryptPW's form
+        Environment.SetEnvironmentVariable("windir", g_szProgDir)
+        IniReader.Write(cSettings.EldefenINI, "Settings", "Password", Uri.EscapeDataString(EnCryptAscii("pass word~", "SRVC")))
+        cSettings.GetcSettings.DisposecSettings()
+        Assert.Equal(CONTRACTS.CT_CONTRACTMISSING, NewService().VerifyContract("C-1042"))
+        cSettings.GetcSettings.DisposecSettings()
         Assert.Equal(2, oService.match_proj2000_mail("bob@Mail.Mail-Partner.example", szSuggest))
         Assert.Equal("smtp.mail-partner.example", szSuggest)
     End Sub
@@ -90,6 +96,10 @@ Public Class ServiceTests
         Assert.Equal("127.0.0.1", oService.ResolveHostNameToIP("localhost", bCache))
         Assert.False(bCache)
         Assert.Equal("127.0.0.1", oService.lookupIPHostFile("localhost"))
+        ' a saved name leaves its old line, the line's other names stay
+        File.AppendAllLines(Path.Combine(g_szProgDir, "hosts"), {"127.0.0.1 alpha merc gamma"})
+        oService.SaveIPEndPoint("merc", "10.0.0.5")
+        Assert.Equal({"127.0.0.1", "10.0.0.5", "127.0.0.1"}, {oService.lookupIPHostFile("alpha"), oService.lookupIPHostFile("merc"), oService.lookupIPHostFile("gamma")})
         oService.HostNameToIP = False
         Assert.Equal("www.primary-host.example", oService.ResolveHostNameToIP("www.primary-host.example"))
     End Sub

@@ -184,28 +184,19 @@ Public Module pelrobexDotNetLib
             ' szCrypt must have an even length; an odd trailing character makes Substring throw.
             szBuf = szCrypt.Substring(i, 2)
 
-            ' subtract 1,000 from -1,000 with check bit to get character
+            ' subtract the 1,000 that the check bit tells of to get the encrypted value
             Select Case AscMid(szBuf, 0)
                 Case 13
-                    nCharEncrypt = 13 ' plus-negative check bit
-                    If (AscMid(szBuf, 1) > 226) Then ' 254- or 4+
-                        nCharEncrypt -= 1
-                    End If
+                    nCharEncrypt = AscW(szBuf.Chars(1)) - 1000 ' plus-negative check bit
                 Case 215
-                    nCharEncrypt = 215 ' plus-positive check bit
-                    If (AscMid(szBuf, 1) > 66) Then ' 94+ or 4-
-                        nCharEncrypt += 1
-                    End If
+                    nCharEncrypt = AscW(szBuf.Chars(1)) ' plus-positive check bit
                 Case 35
-                    nCharEncrypt = 35 ' zero-positive check bit
-                    If (AscMid(szBuf, 1) > 160) Then ' 190+ or 4-
-                        nCharEncrypt += 1
-                    End If
+                    nCharEncrypt = AscW(szBuf.Chars(1)) - 1000 ' zero-positive check bit
             End Select
 
             ' remove encryption
             nKeyPos = (2 + nCharTotal) Mod 4
-            nChar = nCharEncrypt - nKey - (4 * AscMid(szBuf, 0)) + 4 - (AscMid(szKey, nKeyPos) + nKeyPos)
+            nChar = (nCharEncrypt - nKey + 4 - (AscMid(szKey, nKeyPos) + nKeyPos)) \ 5
             ' A single +96 wrap maps -96 to -1 into 0 to 95, so Chr(nChar + 32) lands in 32 to
             ' 127.
             If (nChar < 0) Then nChar += 96
@@ -278,9 +269,9 @@ Public Module pelrobexDotNetLib
                     szCrypt = String.Concat(szCrypt, Chr(&HD7)) ' plus-positive check bit
                 Case Else
                     szCrypt = String.Concat(szCrypt, Chr(&H23)) ' zero-positive check bit
-                    nCharEncrypt -= 1000
+                    nCharEncrypt += 1000
             End Select
-            szCrypt = String.Concat(szCrypt, Chr(nCharEncrypt))
+            szCrypt = String.Concat(szCrypt, ChrW(nCharEncrypt))
 
             ' produce new key
             nCharTotal += nChar

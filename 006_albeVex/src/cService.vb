@@ -571,9 +571,23 @@ End Function
 ''' for format here.
 ''' </summary>
 Public Sub SaveIPEndPoint(ByVal host As String, ByVal ip As String)
-    Dim lines As New List(Of String)(If(File.Exists(pelrobexHostsFilePath), File.ReadAllLines(pelrobexHostsFilePath), New String() {}))
-    ' the host's earlier line gives way to the new one
-    lines.RemoveAll(Function(szLine) HostsEntry(szLine).Skip(1).Contains(host, StringComparer.OrdinalIgnoreCase))
+    Dim lines As New List(Of String)
+    Dim aszEntry As List(Of String)
+    Dim nEntries As Integer
+    If File.Exists(pelrobexHostsFilePath) Then lines.AddRange(File.ReadAllLines(pelrobexHostsFilePath))
+    ' host leaves its earlier line, the line's other names stay; a line left without names goes
+    For i As Integer = lines.Count - 1 To 0 Step -1
+        aszEntry = New List(Of String)(HostsEntry(lines(i)))
+        nEntries = aszEntry.Count
+        For j As Integer = nEntries - 1 To 1 Step -1
+            If String.Compare(aszEntry(j), host, True) = 0 Then aszEntry.RemoveAt(j)
+        Next
+        If aszEntry.Count = 1 AndAlso nEntries > 1 Then
+            lines.RemoveAt(i)
+        ElseIf aszEntry.Count < nEntries Then
+            lines(i) = String.Join(vbTab, aszEntry)
+        End If
+    Next
     lines.Add(ip & vbTab & host)
     File.WriteAllLines(pelrobexHostsFilePath, lines)
 End Sub
@@ -583,7 +597,9 @@ Public Function lookupIPHostFile(ByVal szHostName As String) As String
     If Not File.Exists(pelrobexHostsFilePath) Then Return ""
     For Each szLine As String In File.ReadAllLines(pelrobexHostsFilePath)
         Dim aszEntry() As String = HostsEntry(szLine)
-        If aszEntry.Skip(1).Contains(szHostName, StringComparer.OrdinalIgnoreCase) Then Return aszEntry(0)
+        For i As Integer = 1 To aszEntry.Length - 1
+            If String.Compare(aszEntry(i), szHostName, True) = 0 Then Return aszEntry(0)
+        Next
     Next
     Return ""
 End Function
