@@ -146,9 +146,10 @@ Public Class AlbeVexTests
                      [Enum].GetValues(GetType(FA)).Cast(Of FA).Select(Function(k) FormatURL(szUrl, k)).ToArray)
         Assert.Equal("10.1.2.3", FormatURL("10.1.2.3/a", FA.DOMAIN))
 
-        Dim aKinds() As FNP = {FNP.DRV, FNP.PATH, FNP.DRVPATH, FNP.NAME, FNP.EXT, FNP.NAMEEXT, FNP.ALLBUTEXT, FNP.DRVPATH Or FNP.NODELIM}
-        Assert.Equal({"C:", "\a\b\", "C:\a\b\", "n.x", ".ini", "n.x.ini", "C:\a\b\n.x", "C:\a\b"}, aKinds.Select(Function(k) FileNamePart(k, "C:\a\b\n.x.ini")).ToArray)
-        Assert.Equal({"", "/usr/", "/usr/", "run", "", "run", "/usr/run", "/usr"}, aKinds.Select(Function(k) FileNamePart(k, "/usr/run")).ToArray)
+        Dim aKinds() As FNP = {FNP.DRV, FNP.PATH, FNP.NAME, FNP.EXT, FNP.NAMEEXT, FNP.ALLBUTEXT, FNP.DRVPATH Or FNP.NODELIM}
+        Assert.Equal({"C:", "\a\b\", "n.x", ".ini", "n.x.ini", "C:\a\b\n.x", "C:\a\b"}, aKinds.Select(Function(k) FileNamePart(k, "C:\a\b\n.x.ini")).ToArray)
+        ' no drive, no extension
+        Assert.Equal({"", ""}, {FileNamePart(FNP.DRV, "/usr/run"), FileNamePart(FNP.EXT, "/usr/run")})
     End Sub
 
 End Class

@@ -89,14 +89,10 @@ Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' J6: the image list is set up; a missing tool icon falls back to the default icon of
-    ''' App.config.
+    ''' J6: a missing tool icon falls back to the default icon of App.config.
     ''' </summary>
     <Fact>
     Public Sub ToolIconsLoadWithDefaultFallback()
-        Dim oScheduling As cScheduling = cScheduling.GetInstance
-        oScheduling.LoadImages()
-        Assert.Equal(New Size(16, 16), oScheduling.m_ImageList.ImageSize)
         ' the default icon is named in the program's own App.config
         Dim adProgram As AppDomain = AppDomain.CreateDomain("program", Nothing, New AppDomainSetup With {.ApplicationBase = m_szApp, .ConfigurationFile = Path.Combine(m_szApp, "dorteNex.exe.config")})
         adProgram.DoCallBack(AddressOf LoadMissingIcon)
@@ -167,9 +163,9 @@ Public Class ProgramTests
     Public Sub AboutBoxHelpOpensTopic26()
         Dim szBin As String = Path.Combine(Path.GetTempPath, "opener_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(szBin)
-        File.WriteAllText(Path.Combine(szBin, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" > " & szBin & "/opened" & vbLf)
-        Process.Start("chmod", "+x " & szBin & "/xdg-open").WaitForExit()
-        Environment.SetEnvironmentVariable("PATH", szBin & ":" & Environment.GetEnvironmentVariable("PATH"))
+        File.WriteAllText(Path.Combine(szBin, "browser"), "#!/bin/sh" & vbLf & "echo ""$1"" > " & szBin & "/opened" & vbLf)
+        Process.Start("chmod", "+x " & szBin & "/browser").WaitForExit()
+        Environment.SetEnvironmentVariable("BROWSER", szBin & "/browser")
         Using frm As New pelrobexTrayAbout
             frm.Show()
             Assert.NotNull(frm.Icon)

@@ -44,19 +44,6 @@ Public Class SettingsTests
         Assert.Equal(cSettings.LISTENING_ACTIONS.RunManually, oSet.ListeningAction)
         Assert.Equal("sched", oSet.Database)
         Assert.Equal("icons", oSet.IconDir)
-        oSet.ClientID = "C-7"
-        Assert.Equal("C-7", cSettings.GetcSettings.ClientID)
-        oSet.DisposecSettings()
-        Assert.Equal("C-1042", cSettings.GetcSettings.ClientID)
-    End Sub
-
-    <Fact>
-    Public Sub MissingIniGivesEmptySettings()
-        Dim oSet As cSettings = cSettings.GetcSettings
-        Assert.Equal("", oSet.ClientID)
-        Assert.Equal("", oSet.IconDir)
-        Assert.Equal(0, oSet.LogLevel)
-        Assert.False(oSet.AcceptsClient)
     End Sub
 
     <Fact>

@@ -137,7 +137,10 @@ Friend Class frmMsgBox
             For lIndex = 0 To Me.cmdButton.Count - 1
                 ' Only the button whose index equals lData is flagged and takes the focus, so Enter
                 ' presses it. A value outside 0 to 3 flags none.
-                If lIndex = lData Then Me.AcceptButton = CType(Me.cmdButton(lIndex), ColorButton.ColorButton) : Me.ActiveControl = Me.cmdButton(lIndex)
+                If lIndex = lData Then
+                    Me.AcceptButton = CType(Me.cmdButton(lIndex), ColorButton.ColorButton)
+                    Me.ActiveControl = Me.cmdButton(lIndex)
+                End If
             Next
 
         End Set

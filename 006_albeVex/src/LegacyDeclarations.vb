@@ -320,10 +320,14 @@ Public Module pelrobexDotNetLib
     Public Function alaOpenFile(ByRef szFile As String, ByRef szMode As String, ByRef f As Integer) As Integer
         Dim nMode As OpenMode
         Select Case LCase(Left(szMode, 1))
-            Case "w", "o" : nMode = OpenMode.Output
-            Case "a" : nMode = OpenMode.Append
-            Case "b" : nMode = OpenMode.Binary
-            Case Else : nMode = OpenMode.Input
+            Case "w", "o"
+                nMode = OpenMode.Output
+            Case "a"
+                nMode = OpenMode.Append
+            Case "b"
+                nMode = OpenMode.Binary
+            Case Else
+                nMode = OpenMode.Input
         End Select
         Try
             f = FreeFile()
@@ -608,14 +612,22 @@ Public Module pelrobexDotNetLib
         If (nDot < nName) Then nDot = szFile.Length
 
         Select Case nPart And Not FNP.NODELIM
-            Case FNP.DRV : szPart = szFile.Substring(0, nDrv)
-            Case FNP.PATH : szPart = szFile.Substring(nDrv, nName - nDrv)
-            Case FNP.DRVPATH : szPart = szFile.Substring(0, nName)
-            Case FNP.NAME : szPart = szFile.Substring(nName, nDot - nName)
-            Case FNP.EXT : szPart = szFile.Substring(nDot)
-            Case FNP.NAMEEXT : szPart = szFile.Substring(nName)
-            Case FNP.ALLBUTEXT : szPart = szFile.Substring(0, nDot)
-            Case Else : szPart = ""
+            Case FNP.DRV
+                szPart = szFile.Substring(0, nDrv)
+            Case FNP.PATH
+                szPart = szFile.Substring(nDrv, nName - nDrv)
+            Case FNP.DRVPATH
+                szPart = szFile.Substring(0, nName)
+            Case FNP.NAME
+                szPart = szFile.Substring(nName, nDot - nName)
+            Case FNP.EXT
+                szPart = szFile.Substring(nDot)
+            Case FNP.NAMEEXT
+                szPart = szFile.Substring(nName)
+            Case FNP.ALLBUTEXT
+                szPart = szFile.Substring(0, nDot)
+            Case Else
+                szPart = ""
         End Select
         If ((nPart And FNP.NODELIM) = FNP.NODELIM AndAlso (szPart.EndsWith("\") OrElse szPart.EndsWith("/"))) Then
             szPart = szPart.Remove(szPart.Length - 1)

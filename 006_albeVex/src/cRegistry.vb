@@ -491,13 +491,19 @@ Public NotInheritable Class cRegistry
     'Return/Set a value for a given key / value pair
     Default Public Property ValueEx(ByVal ClassKey As EHive, ByVal SectionKey As String, ByVal ValueKey As String, ByVal ValueType As EReg, ByVal DefaultVal As Object) As Object
         Get
-            Me.ClassKey = ClassKey : Me.SectionKey = SectionKey : Me.ValueKey = ValueKey
-            Me.ValueType = ValueType : Me.DefaultProp = DefaultVal
+            Me.ClassKey = ClassKey
+            Me.SectionKey = SectionKey
+            Me.ValueKey = ValueKey
+            Me.ValueType = ValueType
+            Me.DefaultProp = DefaultVal
             Return Value
         End Get
         Set(ByVal vData As Object)
-            Me.ClassKey = ClassKey : Me.SectionKey = SectionKey : Me.ValueKey = ValueKey
-            Me.ValueType = ValueType : Me.DefaultProp = DefaultVal
+            Me.ClassKey = ClassKey
+            Me.SectionKey = SectionKey
+            Me.ValueKey = ValueKey
+            Me.ValueType = ValueType
+            Me.DefaultProp = DefaultVal
             Value = vData
         End Set
     End Property
@@ -532,7 +538,9 @@ Public NotInheritable Class cRegistry
     'Name		:DeleteValueEx()
     'Description:Delete the given value from the regsitry.
     Public Sub DeleteValueEx(ByVal ClassKey As EHive, ByVal SectionKey As String, ByVal ValueKey As String)
-        Me.ClassKey = ClassKey : Me.SectionKey = SectionKey : Me.ValueKey = ValueKey
+        Me.ClassKey = ClassKey
+        Me.SectionKey = SectionKey
+        Me.ValueKey = ValueKey
         DeleteValue()
     End Sub
 

@@ -270,9 +270,11 @@ Public ReadOnly Property NextService() As String
     End Get
 End Property
 
-''' <summary>
-''' Steps on to the next service that answers a ping, the current one last; "" where none does.
-''' </summary>
+'************************************************************************************************
+' description	: step on to the next service that answers a ping, the current one last
+'
+' return		: that service's url, or "" where none does
+'************************************************************************************************
 Public ReadOnly Property NextValidService() As String
     Get
         For i As Integer = 1 To _ServiceURLs.Count
@@ -302,7 +304,10 @@ Public ReadOnly Property LoadBalancedService() As String
         ' the list's services that answer a ping are balanced, one picked at random each time
         If Not m_bBalancingAttempted Then
             m_bBalancingAttempted = True
-            _ServicesBalancing = New ArrayList(_ServiceURLs.Cast(Of String).Where(AddressOf PingHost).ToArray)
+            _ServicesBalancing = New ArrayList
+            For Each szURL As String In _ServiceURLs
+                If PingHost(szURL) Then _ServicesBalancing.Add(szURL)
+            Next
             m_bLoadBalance = _ServicesBalancing.Count > 0
         End If
         If m_bLoadBalance Then ServiceIndex = _ServiceURLs.IndexOf(_ServicesBalancing(New Random().Next(_ServicesBalancing.Count)))
@@ -386,10 +391,13 @@ Public Function LoadRedunURLs(ByVal pRedunName As String, ByRef condition As Int
     Return LoadRedunURLs(pRedunName, True, condition)
 End Function
 
-''' <summary>
-''' With verify, a missing or stale list is downloaded first, and condition comes back as
-''' VerifyRedunFile's answer; without it the list is read as it is.
-''' </summary>
+'************************************************************************************************
+' description	: with verify, a missing or stale list is downloaded first, and condition comes
+'                 back as VerifyRedunFile's answer; without it the list is read as it is
+'
+' return		: RD_SUCCESS, RD_SERVICESNONE where the list names no service,
+'                 RD_SERVICESFILEMISSING where there is no list
+'************************************************************************************************
 Public Function LoadRedunURLs(ByVal pRedunName As String, ByVal verify As Boolean, ByRef condition As Integer) As RDREDUN
     If pRedunName <> "" Then _RedunFullName = Path.Combine(m_szRedunPath, pRedunName & ".ini")
     condition = If(verify, VerifyRedunFile(), RDREDUN.RD_SERVICESCURRENT)
@@ -508,9 +516,12 @@ Public Function match_proj2000_mail(ByVal address As String, Optional ByRef sugg
     Dim szHost As String = ""
     SplitURL(address.Substring(address.IndexOf("@"c) + 1), szHost)
     Select Case szHost.ToLower
-        Case KNEWPROJ2000SERVER : match_proj2000_mail = 1
-        Case KOLDPROJ2000SERVER : match_proj2000_mail = 2
-        Case Else : Return 0
+        Case KNEWPROJ2000SERVER
+            match_proj2000_mail = 1
+        Case KOLDPROJ2000SERVER
+            match_proj2000_mail = 2
+        Case Else
+            Return 0
     End Select
     suggest = KNEWPROJ2000SERVER
 End Function
@@ -556,7 +567,13 @@ Public Function diagnose() As RDDIAGNOSE
         m_lDiagCode = If(m_inet.IsDNSDown, RDDIAGNOSE.RD_DNSUNREACHABLE, RDDIAGNOSE.RD_HOSTNOTFOUND)
     ElseIf Not ServicePingable Then
         ' where no server of the list answers a ping, all may be down
-        m_lDiagCode = If(_ServiceURLs.Cast(Of String).Any(AddressOf PingHost), RDDIAGNOSE.RD_SERVERUNREACHABLE, RDDIAGNOSE.RD_POSSIBLESERVERSDOWN)
+        m_lDiagCode = RDDIAGNOSE.RD_POSSIBLESERVERSDOWN
+        For Each szURL As String In _ServiceURLs
+            If PingHost(szURL) Then
+                m_lDiagCode = RDDIAGNOSE.RD_SERVERUNREACHABLE
+                Exit For
+            End If
+        Next
     ElseIf m_inet.getURLAsBuffer(IPURL(Service), szBuffer) >= 500 Then
         ' the server answers a ping, but its service no request (a WinInet error code is 12000 up)
         m_lDiagCode = RDDIAGNOSE.RD_POSSIBLESERVICESDOWN
@@ -592,7 +609,11 @@ Public Sub SaveIPEndPoint(ByVal host As String, ByVal ip As String)
     File.WriteAllLines(pelrobexHostsFilePath, lines)
 End Sub
 
-' the address of szHostName in the hosts file, or ""
+'************************************************************************************************
+' description	: look szHostName up in our local hosts file
+'
+' return		: its address, or "" where the file names it nowhere
+'************************************************************************************************
 Public Function lookupIPHostFile(ByVal szHostName As String) As String
     If Not File.Exists(pelrobexHostsFilePath) Then Return ""
     For Each szLine As String In File.ReadAllLines(pelrobexHostsFilePath)
@@ -652,9 +673,12 @@ Public Function UpdateRedundancyFile() As Boolean
     Dim aszURLs() As String
     If File.Exists(_RedunFullName) AndAlso File.GetLastWriteTime(_RedunFullName) > Now.AddDays(-RF_STALEDAYS) Then Return True
     Select Case FileNamePart(FNP.NAME, _RedunFullName).ToLower
-        Case _REDUNBETA : aszURLs = {KRFB_URL_1, KRFB_URL_2, KRFB_URL_3}
-        Case _REDUNINTERNAL : aszURLs = {KRFI_URL_1, KRFI_URL_2}
-        Case Else : aszURLs = {KRF_URL_1, KRF_URL_2, KRF_URL_3}
+        Case _REDUNBETA
+            aszURLs = {KRFB_URL_1, KRFB_URL_2, KRFB_URL_3}
+        Case _REDUNINTERNAL
+            aszURLs = {KRFI_URL_1, KRFI_URL_2}
+        Case Else
+            aszURLs = {KRF_URL_1, KRF_URL_2, KRF_URL_3}
     End Select
     ' each location in turn, until one serves a list that names this application's services
     For Each szURL As String In aszURLs

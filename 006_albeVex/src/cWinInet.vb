@@ -215,11 +215,16 @@ Public NotInheritable Class cWinInet
             resp = ex.Response
         Catch ex As Net.WebException
             Select Case ex.Status
-                Case Net.WebExceptionStatus.NameResolutionFailure : SendRequest = ERROR_INTERNET_NAME_NOT_RESOLVED
-                Case Net.WebExceptionStatus.ConnectFailure : SendRequest = ERROR_INTERNET_CANNOT_CONNECT
-                Case Net.WebExceptionStatus.Timeout : SendRequest = ERROR_INTERNET_TIMEOUT
-                Case Net.WebExceptionStatus.SecureChannelFailure, Net.WebExceptionStatus.TrustFailure : SendRequest = ERROR_INTERNET_SECURITY_CHANNEL_ERROR
-                Case Else : SendRequest = ERROR_INTERNET_CONNECTION_ABORTED
+                Case Net.WebExceptionStatus.NameResolutionFailure
+                    SendRequest = ERROR_INTERNET_NAME_NOT_RESOLVED
+                Case Net.WebExceptionStatus.ConnectFailure
+                    SendRequest = ERROR_INTERNET_CANNOT_CONNECT
+                Case Net.WebExceptionStatus.Timeout
+                    SendRequest = ERROR_INTERNET_TIMEOUT
+                Case Net.WebExceptionStatus.SecureChannelFailure, Net.WebExceptionStatus.TrustFailure
+                    SendRequest = ERROR_INTERNET_SECURITY_CHANNEL_ERROR
+                Case Else
+                    SendRequest = ERROR_INTERNET_CONNECTION_ABORTED
             End Select
             RaiseEvent Status(SendRequest, url, 0, Nothing)
             Exit Function

@@ -4,7 +4,6 @@
 ''' GET with the file of that path under its folder (404 where there is none), and a POST, a
 ''' contract check, with CT_CONTRACTMISSING (-2): it holds no contracts, so it refuses every
 ''' customer. The program folder's hosts file points the KRF host names at Host.
-''' Run alone: KrfServer.exe FOLDER [PORT]
 ''' </summary>
 Public Class KrfServer
 
@@ -43,7 +42,6 @@ Public Class KrfServer
             End Try
             Dim szFile As String = IO.Path.GetFullPath(IO.Path.Combine(m_szFolder, Uri.UnescapeDataString(ctx.Request.Url.AbsolutePath).TrimStart("/"c)))
             If ctx.Request.HttpMethod = "POST" Then
-                Console.WriteLine("contract check refused: " & New IO.StreamReader(ctx.Request.InputStream).ReadToEnd)
                 data = Text.Encoding.ASCII.GetBytes("-2")
             ElseIf szFile.StartsWith(m_szFolder) AndAlso IO.File.Exists(szFile) Then
                 data = IO.File.ReadAllBytes(szFile)
@@ -58,17 +56,6 @@ Public Class KrfServer
 
     Public Sub [Stop]()
         m_oListener.Stop()
-    End Sub
-
-    Public Shared Sub Main(ByVal args() As String)
-        If args.Length = 0 Then
-            Console.WriteLine("usage: KrfServer.exe FOLDER [PORT]")
-            Return
-        End If
-        Dim oServer As New KrfServer(args(0), If(args.Length > 1, CInt(args(1)), 0))
-        Console.WriteLine("serving {0} on http://{1}/; Enter stops", args(0), oServer.Host)
-        Console.ReadLine()
-        oServer.Stop()
     End Sub
 
 End Class
