@@ -48,6 +48,10 @@ Public Class ProgramTests
                 Assert.Contains("Scheduler started", fnLog())
                 Assert.Contains("a.ini), creating tool", fnLog())
 
+                ' only this machine's processes reach it, not the network
+                Dim oAddress As Net.IPAddress = Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces.SelectMany(Function(n) n.GetIPProperties.UnicastAddresses).
+                    Select(Function(u) u.Address).First(Function(a) a.AddressFamily = Net.Sockets.AddressFamily.InterNetwork AndAlso Not Net.IPAddress.IsLoopback(a))
+                Assert.Throws(Of Net.Sockets.SocketException)(Sub() Call New Net.Sockets.TcpClient().Connect(oAddress, iPort))
                 Dim oClient As New valbeVo.cScheduler(iPort)
                 oClient.Refresh()
                 oClient.Shutdown()

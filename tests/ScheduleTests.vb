@@ -96,6 +96,7 @@ Public Class ScheduleTests
                                   Dim oScheduler As New clsScheduler
                                   oScheduler.Start()
                                   oScheduler.Suspend = True
+                                  Assert.False(cScheduling.GetInstance.m_bEnabled)
                                   Thread.Sleep(2500)
                                   oScheduler.ShowTools()
                                   Assert.False(File.Exists(szOut))

@@ -148,7 +148,7 @@ namespace ColorButton
 					// Paints synchronously through a window Graphics so the pressed look is on
 					// screen before the click handlers run. The sleep keeps it visible briefly,
 					// and OnMouseLeave then returns the state to Normal.
-					OnPaint(new PaintEventArgs(Graphics.FromHwnd(Handle), ClientRectangle));
+					using (Graphics g = Graphics.FromHwnd(Handle)) OnPaint(new PaintEventArgs(g, ClientRectangle));
 
 					this.OnClick(EventArgs.Empty);
 					Thread.Sleep(50);
@@ -211,7 +211,7 @@ namespace ColorButton
 				{
 					_State = _States.Clicked;
 					Invalidate();
-					OnPaint(new PaintEventArgs(Graphics.FromHwnd(Handle), ClientRectangle));
+					using (Graphics g = Graphics.FromHwnd(Handle)) OnPaint(new PaintEventArgs(g, ClientRectangle));
 
 					this.OnClick(EventArgs.Empty);
 					Thread.Sleep(25);
@@ -228,6 +228,7 @@ namespace ColorButton
 			Rectangle r = pevent.ClipRectangle;
 			SolidBrush b = new SolidBrush(this.BackColor);
 			pevent.Graphics.FillRectangle(b, r);
+			b.Dispose();
 		}
 
 		#endregion
@@ -928,7 +929,7 @@ namespace ColorButton
 			{
 				_State = _States.Clicked;
 				Invalidate();
-				OnPaint(new PaintEventArgs(Graphics.FromHwnd(Handle), ClientRectangle));
+				using (Graphics g = Graphics.FromHwnd(Handle)) OnPaint(new PaintEventArgs(g, ClientRectangle));
 
 				this.OnClick(EventArgs.Empty);
 				Thread.Sleep(50);

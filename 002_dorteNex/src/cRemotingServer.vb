@@ -15,9 +15,9 @@ Public Class cRemotingServer
     '---------------------------------------------------------------------------------------------------------------------
     Public Sub New()
 
-        ' register a TcpChannel with port specified in config.xml
-        ' you can specify other properties on the channel in constructor or later - usually not needed
-        chan = New TcpServerChannel(g_iconfig_port)
+        ' register a TcpChannel with port specified in config.xml; it takes no call from another
+        ' machine, since the channel neither authenticates nor encrypts
+        chan = New TcpServerChannel(New Hashtable From {{"port", g_iconfig_port}, {"rejectRemoteRequests", True}}, Nothing)
         ChannelServices.RegisterChannel(chan, False)
 
         ' register the proxy types with specific URIs

@@ -122,11 +122,7 @@ Module modMain
                     Case "-0"
                         g_iTileXRes = 0
                         g_iTileYRes = 0
-                    Case "-1"
-                    Case "-2"
-                    Case "-3"
-                    Case "-4"
-                    Case "-5"
+                    Case "-1", "-2", "-3", "-4", "-5"
                         If param.Substring(0, 1) = "-" Then
                             g_iTileXRes = CInt(param.Substring(1, param.Length - 1))
                         End If

@@ -49,9 +49,9 @@ Public NotInheritable Class cScheduling
     Private m_szToolsDir As String
     Private m_szIconsDir As String
 	''' <summary>
-	''' What clsScheduler.Suspend reads and writes: True suspends the schedule.
+	''' False while clsScheduler.Suspend is True: RunSchedule runs no tool.
 	''' </summary>
-	Public m_bEnabled As Boolean
+	Public m_bEnabled As Boolean = True
     Private Shared m_Scheduling As cScheduling
 	Private _eLog As cLog
 
@@ -132,12 +132,12 @@ Public NotInheritable Class cScheduling
                 ' The copy goes through text streams. StreamWriter writes UTF-8 by default, so the
                 ' result can differ byte for byte from the source. Append is False, so an existing
                 ' file of the same name is overwritten.
-                Dim sr As StreamReader = New StreamReader(szFile)
-                Dim sw As StreamWriter = New StreamWriter(m_szToolsDir & _
+                Using sr As StreamReader = New StreamReader(szFile), sw As StreamWriter = New StreamWriter(m_szToolsDir & _
 														Path.GetFileName(szFile), False)
-                sw.Write(sr.ReadToEnd)
-                sw.Close()
-                sr.Close()
+                    sw.Write(sr.ReadToEnd)
+                    sw.Close()
+                    sr.Close()
+                End Using
 
                 ' now look for the default page, if we have one, sync that file
                 ' as well
@@ -147,11 +147,11 @@ Public NotInheritable Class cScheduling
                 If (szDoc <> "") Then
                     ' no need to get all fancy here since this is an ini
                     ' and it's only one value
-                    sr = New StreamReader(Path.GetDirectoryName(szFile) & "\" & szDoc)
-                    sw = New StreamWriter(m_szToolsDir & szDoc, False)
-                    sw.Write(sr.ReadToEnd)
-                    sw.Close()
-                    sr.Close()
+                    Using sr As StreamReader = New StreamReader(Path.GetDirectoryName(szFile) & "\" & szDoc), sw As StreamWriter = New StreamWriter(m_szToolsDir & szDoc, False)
+                        sw.Write(sr.ReadToEnd)
+                        sw.Close()
+                        sr.Close()
+                    End Using
                 End If
 
                 ' the schedule should now be in place
@@ -306,7 +306,7 @@ Public NotInheritable Class cScheduling
     ''' </summary>
     Public Sub RunSchedule()
         Dim dtNow As Date = Now
-        If m_bEnabled Then Return
+        If Not m_bEnabled Then Return
         ' a copy, since a watched change may reload the tools meanwhile
         For Each oTool As cTool In m_RunTools.ToArray()
             If oTool.CheckRun(dtNow) Then oTool.Run(True)

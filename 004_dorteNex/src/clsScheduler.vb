@@ -27,14 +27,14 @@ Public Class clsScheduler
     End Sub
 
     ''' <summary>
-    ''' Reads and writes cScheduling.m_bEnabled directly. No other step runs when the value changes.
+    ''' Reads and writes the inverse of cScheduling.m_bEnabled directly. No other step runs when the value changes.
     ''' </summary>
     Public Property Suspend() As Boolean
         Get
-            Return cScheduling.GetInstance.m_bEnabled
+            Return Not cScheduling.GetInstance.m_bEnabled
         End Get
         Set(ByVal Value As Boolean)
-            cScheduling.GetInstance.m_bEnabled = Value
+            cScheduling.GetInstance.m_bEnabled = Not Value
         End Set
     End Property
 End Class

@@ -91,7 +91,7 @@ Public Class cMsgBox
             Case MsgBoxStyle.RetryCancel
                 sButtons = Split("Retry,Cancel", ",")
                 bButtons = New Boolean() {False, True}
-                lDefault = 0
+                lDefault = IIf((Buttons And MsgBoxStyle.DefaultButton2), 1, 0)
             Case Else
                 sButtons = Split("OK", ",")
                 bButtons = New Boolean() {False}
@@ -127,7 +127,7 @@ NextLine:
 
             Do
                 'Get next line
-                Prompt = Right$(Prompt, Len(Prompt) - i - 1)
+                Prompt = Right$(Prompt, Len(Prompt) - i - IIf(Mid$(Prompt, i + 1, 1) = vbLf, 1, 0))
 
                 'Check if there is another line
                 i = InStr(1, Prompt, Chr(13))

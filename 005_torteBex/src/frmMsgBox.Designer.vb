@@ -2,6 +2,7 @@
     Partial Class frmMsgBox
 #Region "Windows Form Designer generated code "
     <System.Diagnostics.DebuggerStepThrough()> Protected Overloads Overrides Sub Dispose(ByVal Disposing As Boolean)
+        If Disposing AndAlso components IsNot Nothing Then components.Dispose()
         MyBase.Dispose(Disposing)
     End Sub
 

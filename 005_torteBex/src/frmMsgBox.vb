@@ -298,7 +298,8 @@ Friend Class frmMsgBox
             oButton.ForeColor = SystemColors.ControlText
             lIndex = lIndex + lHButtons + BUTTON_GAP
         Next
-        lHeight = lIndex + MSG_GAP * 2 + lHeight + LABEL_GAP + cmd0.Height
+        ' lIndex now holds the right edge of the last button, so the caption height is read again.
+        lHeight = GetSystemMetrics(SM_CYCAPTION) + MSG_GAP * 2 + lHeight + LABEL_GAP + cmd0.Height
         ' Now size.
         If lHeight > MAX_HEIGHT Then
             Me.lblMessage.Height = Me.lblMessage.Height - (lHeight - MAX_HEIGHT)

@@ -145,7 +145,7 @@ Public NotInheritable Class cWinInet
     ''' bytes. Returns 0 on success or SOCKET_ERROR on failure.
     ''' </summary>
     <System.Runtime.InteropServices.DllImportAttribute("wsock32.dll", SetLastError:=True, _
-     EntryPoint:="GetHostName", CharSet:=System.Runtime.InteropServices.CharSet.Auto)> Private Shared Function GetHostName(ByVal szHost As System.Text.StringBuilder, ByVal dwHostLen As Integer) As Integer
+     EntryPoint:="gethostname", CharSet:=System.Runtime.InteropServices.CharSet.Auto)> Private Shared Function GetHostName(ByVal szHost As System.Text.StringBuilder, ByVal dwHostLen As Integer) As Integer
     End Function
 
     ' Windows Internet library function

@@ -89,16 +89,16 @@ End Interface
 #End If
     End Sub
 
-    Private Sub cTrayMessage_NotifiyParent(ByVal pszKey As String)
-        Dim cTray As cNotifier
+    Private Sub cTrayMessage_NotifiyParent(ByVal pszKey As String, ByVal cTray As cNotifier)
+        Dim i As Integer
 #If DEBUG = False Then
         Try
 #End If
-        If Not String.IsNullOrEmpty(pszKey) AndAlso m_Notifiers.Contains(pszKey) Then
-            cTray = CType(m_Notifiers(pszKey), cNotifier)
-            RemoveHandler cTray.NotifyParent, AddressOf cTrayMessage_NotifiyParent
-            m_Notifiers.Remove(pszKey)
-        End If
+        ' the closed notifier's own entry goes, keyed or not
+        RemoveHandler cTray.NotifyParent, AddressOf cTrayMessage_NotifiyParent
+        For i = m_Notifiers.Count To 1 Step -1
+            If m_Notifiers(i) Is cTray Then m_Notifiers.Remove(i)
+        Next
 #If DEBUG = False Then
         Catch
             Trace.WriteLine("")
@@ -117,7 +117,7 @@ End Class
     Private m_szMainCaption As String
 
     Private _sos As System.Threading.ManualResetEvent
-    Public Event NotifyParent(ByVal pszKey As String)
+    Public Event NotifyParent(ByVal pszKey As String, ByVal oNotifier As cNotifier)
 
     Public Sub New(ByVal szCaption As String, ByVal szAction As String, ByVal szCommand As String, ByVal szKey As String, ByVal szMainCaption As String)
         m_szCaption = szCaption
@@ -172,7 +172,7 @@ End Class
         RemoveHandler taskbarNotifier1.CloseButtonClick, AddressOf Notifier_CloseButtonClick
         RemoveHandler taskbarNotifier1.TitleClick, AddressOf Notifier_TitleClick
         RemoveHandler taskbarNotifier1.TextClick, AddressOf Notifier_TextClick
-        RaiseEvent NotifyParent(m_szKey)
+        RaiseEvent NotifyParent(m_szKey, Me)
         taskbarNotifier1.Dispose()
 #If DEBUG = False Then
         Catch
@@ -188,7 +188,7 @@ End Class
         RemoveHandler taskbarNotifier1.TitleClick, AddressOf Notifier_TitleClick
         RemoveHandler taskbarNotifier1.CloseButtonClick, AddressOf Notifier_CloseButtonClick
         RemoveHandler taskbarNotifier1.TextClick, AddressOf Notifier_TextClick
-        RaiseEvent NotifyParent(m_szKey)
+        RaiseEvent NotifyParent(m_szKey, Me)
         taskbarNotifier1.Dispose()
 #If DEBUG = False Then
         Catch
@@ -203,9 +203,9 @@ End Class
 #If DEBUG = False Then
         Try
 #End If
-        AddHandler taskbarNotifier1.TitleClick, AddressOf Notifier_TitleClick
-        AddHandler taskbarNotifier1.CloseButtonClick, AddressOf Notifier_CloseButtonClick
-        AddHandler taskbarNotifier1.TextClick, AddressOf Notifier_TextClick
+        RemoveHandler taskbarNotifier1.TitleClick, AddressOf Notifier_TitleClick
+        RemoveHandler taskbarNotifier1.CloseButtonClick, AddressOf Notifier_CloseButtonClick
+        RemoveHandler taskbarNotifier1.TextClick, AddressOf Notifier_TextClick
         szCommand = m_szCommand
         If szCommand = "logs" Then
             szParentDir = System.IO.Directory.GetParent(Application.StartupPath).FullName
