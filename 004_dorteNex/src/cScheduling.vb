@@ -135,8 +135,6 @@ Public NotInheritable Class cScheduling
                 Using sr As StreamReader = New StreamReader(szFile), sw As StreamWriter = New StreamWriter(m_szToolsDir & _
 														Path.GetFileName(szFile), False)
                     sw.Write(sr.ReadToEnd)
-                    sw.Close()
-                    sr.Close()
                 End Using
 
                 ' now look for the default page, if we have one, sync that file
@@ -149,8 +147,6 @@ Public NotInheritable Class cScheduling
                     ' and it's only one value
                     Using sr As StreamReader = New StreamReader(Path.GetDirectoryName(szFile) & "\" & szDoc), sw As StreamWriter = New StreamWriter(m_szToolsDir & szDoc, False)
                         sw.Write(sr.ReadToEnd)
-                        sw.Close()
-                        sr.Close()
                     End Using
                 End If
 
