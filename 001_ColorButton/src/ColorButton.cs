@@ -540,7 +540,7 @@ namespace ColorButton
 			// Insets one pixel on every side so the border stroke is not clipped by the client
 			// edge.
 			Rectangle r = new Rectangle(this.ClientRectangle.X + 1, this.ClientRectangle.Y + 1, this.ClientRectangle.Width - 2, this.ClientRectangle.Height - 2);
-			SizeF TextSize = e.Graphics.MeasureString(((Control)this).Text.Trim(), base.Font, r.Width);
+			SizeF TextSize = e.Graphics.MeasureString(this.Text.Trim(), base.Font, r.Width);
 
 			int indexOfMnemonic = base.Text.IndexOf("&");
 			SizeF mnemonicSize;
@@ -643,7 +643,7 @@ namespace ColorButton
 						}
 						break;
 				}
-				e.Graphics.DrawString(((Control)this).Text.Trim(), base.Font, new SolidBrush(base.ForeColor), XPos, YPos, _hotkeyFmt);
+				e.Graphics.DrawString(this.Text.Trim(), base.Font, new SolidBrush(base.ForeColor), XPos, YPos, _hotkeyFmt);
 			}
 			else
 			{
@@ -664,7 +664,7 @@ namespace ColorButton
 						DrawRoundRect(e.Graphics, NormalBrush, new Pen(_NormalBorderColor, 1), r, _Curvature, false, Color.Black);
 						break;
 				}
-				e.Graphics.DrawString(((Control)this).Text, base.Font, new SolidBrush(base.ForeColor), XPos, YPos, _hotkeyFmt);
+				e.Graphics.DrawString(this.Text, base.Font, new SolidBrush(base.ForeColor), XPos, YPos, _hotkeyFmt);
 			}
 		}
 
@@ -894,9 +894,7 @@ namespace ColorButton
 		/// </summary>
 		public static int DoubleToInt(double value)
 		{
-			int result = decimal.ToInt32(decimal.Floor(decimal.Parse(value.ToString())));
-
-			return result;
+			return decimal.ToInt32(decimal.Floor(decimal.Parse(value.ToString())));
 		}
 
 		#endregion

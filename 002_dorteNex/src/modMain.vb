@@ -50,7 +50,6 @@ Module modMain
         If Command() <> "" Then
             Dim sParams() As String = Split(LCase(Command()), " ")
 
-            Dim i As Int32 = 0
             For Each param In sParams
                 Select Case param
                     Case "-localconfig"
@@ -134,7 +133,6 @@ Module modMain
                             g_iTileXRes = CInt(param.Substring(1, param.Length - 1))
                         End If
                 End Select
-                i += 1
                 If param = "-taskfile" Then
                     'g_TaskFileGUID set in clientfunctions if not defined already
                     g_ScheduleJobFileName = Command().Substring(Command().IndexOf("-taskfile") + 10, Command().Length - (Command().IndexOf("-taskfile") + 10))

@@ -173,7 +173,6 @@ Friend Class frmMsgBox
         Dim lWidth As Integer
         Dim lTop As Integer
         Dim lHeight As Integer
-        Dim rsTemp As String
         Dim sImage As String
         Dim lHresolution As Integer = Screen.PrimaryScreen.Bounds.Width
         Dim lVresolution As Integer = Screen.PrimaryScreen.Bounds.Height

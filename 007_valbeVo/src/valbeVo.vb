@@ -128,7 +128,6 @@ End Class
     End Sub
 
     Public Sub Notify(ByRef _e As System.Threading.ManualResetEvent)
-        Dim msg As String = m_szCaption
         Dim frmWait As New frmPleaseWait(m_szCommand, 114)
 #If DEBUG = False Then
         Try
