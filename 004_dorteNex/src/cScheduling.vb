@@ -255,7 +255,7 @@ Public NotInheritable Class cScheduling
         Dim i As Integer
         Dim szIniVar As String
         Dim szKey As String
-        Dim cTool As cConfigureObject
+        Dim oTool As cConfigureObject
 
         ErrHandler.Log("Searching for tool id " & szToolFile)
 
@@ -264,8 +264,8 @@ Public NotInheritable Class cScheduling
         szIniVar = n2i(szToolFile)
         For i = 1 To _Tools.Count
             ' have to cast
-            cTool = CType(_Tools(i), cConfigureObject)
-            szKey = n2i(cTool.ProgID)
+            oTool = CType(_Tools(i), cConfigureObject)
+            szKey = n2i(oTool.ProgID)
 
             ErrHandler.Log("Checking " & szKey)
 

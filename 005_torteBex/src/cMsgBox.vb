@@ -39,7 +39,7 @@ Public Class cMsgBox
         Dim sButtons() As String
         Dim bButtons() As Boolean
         Dim lDefault As Integer
-        Dim colButtons As New Collection
+        Dim colLines As New Collection
         Dim i As Integer
 
         ' Any runtime error from here on resumes at NextLine, skipping the remaining setup and the
@@ -120,10 +120,10 @@ NextLine:
 
         If i = 0 Then
             'Single line,
-            colButtons.Add(Prompt)
+            colLines.Add(Prompt)
         Else
             'Multiple line, split and add it.
-            colButtons.Add(Left$(Prompt, i - 1))
+            colLines.Add(Left$(Prompt, i - 1))
 
             Do
                 'Get next line
@@ -134,19 +134,19 @@ NextLine:
 
                 If i = 0 Then
                     'Last line.
-                    colButtons.Add(Prompt)
+                    colLines.Add(Prompt)
                     Exit Do
                 End If
 
                 'Add it to the collection.
-                colButtons.Add(Left$(Prompt, i - 1))
+                colLines.Add(Left$(Prompt, i - 1))
 
             Loop
 
         End If
 
         'Pass it all to picture form.
-        m_sMessage = String.Join(vbCrLf, colButtons.Cast(Of String)())
+        m_sMessage = String.Join(vbCrLf, colLines.Cast(Of String)())
 
         ' Shown without blocking, so the function returns before any button is clicked.
         m_frmMessage.ShowMessage(m_sMessage)
