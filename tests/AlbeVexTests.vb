@@ -2,7 +2,7 @@ Imports System.IO
 Imports albeVex
 
 ''' <summary>
-''' J14 INI files (IniReader, ini4), J15 token lists (CTokens), J16 string, URL and file helpers.
+''' INI files (IniReader, ini4), token lists (CTokens), string, URL and file helpers.
 ''' </summary>
 Public Class AlbeVexTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' J13: the ColorButton raises Click on PerformClick and on Space, and not while disabled.
+''' The ColorButton raises Click on PerformClick and on Space, and not while disabled.
 ''' </summary>
 Public Class ColorButtonTests
 

@@ -2,7 +2,7 @@ Imports albeVex
 Imports netDumbster.smtp
 
 ''' <summary>
-''' J21: cLog initialised from an INI section, its records in the log folder's files, read back
+''' cLog initialised from an INI section, its records in the log folder's files, read back
 ''' field by field, and SMTPSendLogs to a netDumbster server on 127.0.0.1.
 ''' </summary>
 Public Class LogTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' J12: cMsgBox shows the captions, icon and default button of a MsgBoxStyle, and a modal call
+''' cMsgBox shows the captions, icon and default button of a MsgBoxStyle, and a modal call
 ''' returns the MsgBoxResult of the button clicked.
 ''' </summary>
 Public Class MsgBoxTests

@@ -2,7 +2,7 @@ Imports System.IO
 Imports dorteNex
 
 ''' <summary>
-''' The scheduler program (J2, J3, J6, J7, J8, J9, J10, J11) through its own classes.
+''' The scheduler program through its own classes.
 ''' </summary>
 Public Class ProgramTests
 
@@ -26,7 +26,7 @@ Public Class ProgramTests
     End Function
 
     ''' <summary>
-    ''' J2, J3, J7: the program starts, logs and loads both tools; a second process refreshes and
+    ''' The program starts, logs and loads both tools; a second process refreshes and
     ''' shuts it down over remoting.
     ''' </summary>
     <Fact>
@@ -64,7 +64,7 @@ Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' J3: with no tools folder the schedule file is imported, the setting saved and its tool
+    ''' With no tools folder the schedule file is imported, the setting saved and its tool
     ''' loaded; FindTool meets a tool file and its ProgID, and misses other names.
     ''' </summary>
     <Fact>
@@ -93,7 +93,7 @@ Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' J6: a missing tool icon falls back to the default icon of App.config.
+    ''' A missing tool icon falls back to the default icon of App.config.
     ''' </summary>
     <Fact>
     Public Sub ToolIconsLoadWithDefaultFallback()
@@ -109,7 +109,7 @@ Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' J8, J9: clsPopup shows a popup from this thread on the popup thread; a click on its text
+    ''' clsPopup shows a popup from this thread on the popup thread; a click on its text
     ''' runs its command and closes it. The alert stays until acknowledged; the contract shows its
     ''' values.
     ''' </summary>
@@ -141,7 +141,7 @@ Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' J10: the seconds since the last input grow while idle and start again after a key.
+    ''' The seconds since the last input grow while idle and start again after a key.
     ''' </summary>
     <Fact>
     Public Sub InactivityGrowsAndRestartsOnInput()
@@ -161,7 +161,7 @@ Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' J11: the about box shows the program's icon; Help opens help topic 26.
+    ''' The about box shows the program's icon; Help opens help topic 26.
     ''' </summary>
     <Fact>
     Public Sub AboutBoxHelpOpensTopic26()

@@ -6,7 +6,7 @@ Imports dorteNex
 Imports gardeTix
 
 ''' <summary>
-''' J5, J22 and J4: cTool's schedule and tool kinds, RunSchedule through clsScheduler with Suspend,
+''' cTool's schedule and tool kinds, RunSchedule through clsScheduler with Suspend,
 ''' and the tool folder watch.
 ''' </summary>
 Public Class ScheduleTests

@@ -3,7 +3,7 @@ Imports albeVex
 Imports albeVex.cService
 
 ''' <summary>
-''' J20: cService against the KRF stand-in (stubs/KrfServer) on 127.0.0.1, which each new program
+''' cService against the KRF stand-in (stubs/KrfServer) on 127.0.0.1, which each new program
 ''' folder's hosts file points the KRF host names at.
 ''' </summary>
 Public Class ServiceTests

@@ -3,7 +3,7 @@ Imports albeVex
 Imports albeVex.cRegistry
 
 ''' <summary>
-''' J17 settings (cSettings, and GetCustomerNumber of J16), J18 registry (cRegistry, in HKCU).
+''' Settings (cSettings, and GetCustomerNumber) and the registry (cRegistry, in HKCU).
 ''' </summary>
 Public Class SettingsTests
     Implements IDisposable

@@ -1,7 +1,7 @@
 Imports System.Reflection
 
 ''' <summary>
-''' J8: cTrayMessages.ShowMessage shows a TaskBarNotifier; with the command None a click on its text
+''' cTrayMessages.ShowMessage shows a TaskBarNotifier; with the command None a click on its text
 ''' runs nothing and the popup closes by itself.
 ''' </summary>
 Public Class TrayMessagesTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' J19: cWinInet against an HttpListener on 127.0.0.1 started here. It records the last request's
+''' cWinInet against an HttpListener on 127.0.0.1 started here. It records the last request's
 ''' method, headers and body, and answers 404 for /missing, 201 for a PUT, else "page PATH".
 ''' </summary>
 Public Class WinInetTests
