@@ -207,7 +207,7 @@ namespace ColorButton
 			{
 				// Space or a newline character clicks the button, but only while ShowFocus is
 				// true.
-				if (e.KeyChar == System.Char.Parse(" ") || e.KeyChar == System.Char.Parse("\n"))
+				if (e.KeyChar == ' ' || e.KeyChar == '\n')
 				{
 					_State = _States.Clicked;
 					Invalidate();

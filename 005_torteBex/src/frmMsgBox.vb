@@ -231,13 +231,13 @@ Friend Class frmMsgBox
 
             Select Case m_lIcon
                 Case 1 ' Critical
-                    sImage = System.IO.Path.Combine(System.Environment.CurrentDirectory, "images\error.png")
+                    sImage = System.IO.Path.Combine(System.Environment.CurrentDirectory, "images\" & RES_CRITICAL)
                 Case 2 ' Exclamation
-                    sImage = System.IO.Path.Combine(System.Environment.CurrentDirectory, "images\warning.png")
+                    sImage = System.IO.Path.Combine(System.Environment.CurrentDirectory, "images\" & RES_EXCLAMATION)
                 Case 3 ' Information
-                    sImage = System.IO.Path.Combine(System.Environment.CurrentDirectory, "images\about.png")
+                    sImage = System.IO.Path.Combine(System.Environment.CurrentDirectory, "images\" & RES_INFORMATION)
                 Case 4 ' Question
-                    sImage = System.IO.Path.Combine(System.Environment.CurrentDirectory, "images\help.png")
+                    sImage = System.IO.Path.Combine(System.Environment.CurrentDirectory, "images\" & RES_QUESTION)
             End Select
 
             ' Images are looked up under the current working directory. A missing file hides the
